@@ -1,0 +1,153 @@
+Imports System.Windows.Forms
+Imports System.Threading
+Module modThreadControl
+
+    Private WithEvents classNewER1Client As modIF_ER1_AClient.classER1Client
+
+
+    ' ------ The API 1 Server -------------------------------------------------------
+    Private WithEvents classNewAPI1Server As modIF_Api1_Server.classAPI1Server
+
+    Public Sub evntAPI_evntAPICommandReceived(boolAPICommandReceived As Boolean) _
+        Handles classNewAPI1Server.evntAPICommandReceived
+        If boolAPICommandReceived Then
+            APICommandReceived()
+        End If
+    End Sub
+
+    Public Delegate Sub DelegateevntAPI()
+    Public Sub APICommandReceived()
+        '--------------------------------------------------------------------
+        On Error Resume Next
+        '--------------------------------------------------------------------
+        If GotABotClass.myMap.InvokeRequired And Not boolShutDown Then
+            Dim del As New DelegateevntAPI(AddressOf APICommandReceived)
+            ' Invoke blocks until the main screen's thread has run this method, so the server's
+            ' event call waits until the command is parsed and answered.
+            GotABotClass.Invoke(del)
+        Else
+            If Not boolShutDown Then
+                ' Marks interface 1 as active, so the next timeout check skips it.
+                boolAPIActivity1 = True
+                API1ParseAndRespond()
+            End If
+        End If
+    End Sub
+    ' ------ The API 2 Server -------------------------------------------------------
+    Private WithEvents classNewAPI2Server As modIF_Api2_Server.classAPI2Server
+
+    Public Sub evntAPI_evntAPI2CommandReceived(boolAPICommandReceived As Boolean) _
+        Handles classNewAPI2Server.evntAPICommandReceived
+        If boolAPICommandReceived Then
+            API2CommandReceived()
+        End If
+    End Sub
+
+    Public Delegate Sub DelegateevntAPI2()
+    Public Sub API2CommandReceived()
+        '--------------------------------------------------------------------
+        On Error Resume Next
+        '--------------------------------------------------------------------
+        If GotABotClass.InvokeRequired And Not boolShutDown Then
+            Dim del As New DelegateevntAPI2(AddressOf API2CommandReceived)
+            GotABotClass.Invoke(del)
+        Else
+            If Not boolShutDown Then
+                ' Marks interface 2 as active, so the next timeout check skips it.
+                boolAPIActivity2 = True
+                API2ParseAndRespond()
+            End If
+        End If
+    End Sub
+
+    Private WithEvents classNewLocalRccClient As modLocalRccClient.classLRCCClient
+
+    Private WithEvents classNewGotAGlyphClient As modIF_GotAGlyph_AClient.classGotAGlyphClient
+
+    ' ----- GotAKinect -------------------------------------------------------------
+    Private GotAKinectMainThread As Thread
+    Private WithEvents classNewGotAKinectClient As modIF_GotAKinect_AClient.classGotAKinectClient
+    Public Delegate Sub DelegateevntGotAKinectClient()
+
+    Private WithEvents classNewRoboRealmClient As modIF_RoboRealm_AClient.classRoboRealmClient
+
+    ' ----- LocalizeMovingVisual ---------------------------------------------------
+    Private LocalizeMovingVisualMainThread As Thread
+    Private WithEvents classNewLocalizeMovingVisual _
+            As modLocalizeMovingVisual.classLocalizeMovingVisual
+    Public Delegate Sub DelegateevntLocalizeMoving()
+
+    ' ----- LocalizeMoving2Dscan ---------------------------------------------------
+    Private LocalizeMoving2DscanMainThread As Thread
+    Private WithEvents evntLocalizeMoving2Dscan _
+                        As modLocalizeMoving2Dscan.classLocalizeMoving2Dscan
+    Public Delegate Sub DelegateevntLocalizeMoving2Dscan()
+
+    ' ------------------------------------------------------------------------------
+
+    Private WithEvents classNewObstacleMoving As modPreventCollisions.classObstacleMoving
+
+    Public Sub subCollisionPredictedTop() _
+    Handles classNewObstacleMoving.evntCollisionPredicted
+        subCollisionPredicted()
+    End Sub
+
+    Public Delegate Sub DelegateevntCollisionPredicted()
+    Public Sub subCollisionPredicted()
+        '----------------------------------------------------------------------------
+        On Error Resume Next
+        ' The stop must run on the main screen's thread; other threads pass the call there and
+        ' return.
+        If GotABotClass.InvokeRequired Then
+            Dim del As New DelegateevntCollisionPredicted(AddressOf subCollisionPredicted)
+            GotABotClass.Invoke(del)
+            Exit Sub
+        End If
+
+        ' A prediction while the robot is standing still is ignored.
+        If boolBotIsMoving Then
+            ' The flag is True only while ftnBotStop runs and is cleared straight after.
+            boolCollisionPredicted = True
+            ftnBotStop(modLocalizeDeadReckoning.ftnLocalizeUsingDeadReckoning(tbpBotPose, 0))
+            boolCollisionPredicted = False
+        End If
+
+    End Sub
+
+    Private WithEvents classNewAddImageToQueue As modImageRecognition.classAddImageToQueue
+
+    ''' <summary>
+    ''' Both flags start True, so the first timeout check after startup never reports a timeout.
+    ''' </summary>
+    Private boolAPIActivity1 As Boolean = True
+    Private boolAPIActivity2 As Boolean = True
+
+    Public Sub subCheckForAPITimeout()
+        subDoEventsIfMainThread()
+
+        ' Times out only when the interface is connected and sent no command since the previous
+        ' check.
+        If modIF_Api1_Server.classAPI1Server.Connected And boolAPIActivity1 = False Then
+            intCompassUncertainty = 6666
+            modIF_Api1_Server.subAPITimeout()
+            GotABot.frmDebug.subWriteLogs(Color.DarkGray, " $$$$$$$$######################################## API 1 TIMEOUT = ")
+            GotABotClass.subUpdateAllText(tbpBotPose)
+            subDoEventsIfMainThread()
+        End If
+
+        If modIF_Api2_Server.classAPI2Server.Connected And boolAPIActivity2 = False Then
+            intCompassUncertainty = 7777
+            modIF_Api2_Server.subAPITimeout()
+            GotABot.frmDebug.subWriteLogs(Color.DarkGray, " $$$$$$$$######################################## API 2 TIMEOUT = ")
+            GotABotClass.subUpdateAllText(tbpBotPose)
+            subDoEventsIfMainThread()
+        End If
+
+        ' Cleared after the checks, so the next check reports a timeout only if no command arrived
+        ' in between.
+        boolAPIActivity1 = False
+        boolAPIActivity2 = False
+
+    End Sub
+
+End Module
