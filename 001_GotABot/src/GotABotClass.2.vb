@@ -9,16 +9,16 @@ Partial Public Class GotABotClass
     ''' <summary>
     ''' Image.FromFile throws if the map file is missing, which makes constructing the form fail.
     ''' </summary>
-    Dim imgMap As System.Drawing.Image = System.Drawing.Image.FromFile("GotABot_Map.bmp")
-    Dim bmpMap As Bitmap = New Drawing.Bitmap(1024, 1024)
+    Friend imgMap As System.Drawing.Image = System.Drawing.Image.FromFile("GotABot_Map.bmp")
+    Friend bmpMap As Bitmap = New Drawing.Bitmap(1024, 1024)
 
 
     ''' <summary>
     ''' These read imgMap, so imgMap must stay declared above them; field initializers run in
     ''' declaration order.
     ''' </summary>
-    Dim Map_SizeX As Integer = imgMap.Width
-    Dim Map_SizeY As Integer = imgMap.Height
+    Friend Map_SizeX As Integer = imgMap.Width
+    Friend Map_SizeY As Integer = imgMap.Height
 
     Dim boolMouseDown As Boolean = False
 

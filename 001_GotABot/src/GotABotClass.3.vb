@@ -440,7 +440,7 @@ Partial Public Class GotABotClass
             ' released here so Paint can write the bitmap back.
             imgMap.Dispose()
             bmpMap.Dispose()
-            pMSPaint = Process.Start("mspaint", OpenFD.SafeFileName)
+            pMSPaint = Process.Start("mspaint", OpenFD.FileName)
             ' The UI thread blocks here until Paint closes, and the map is reloaded only after
             ' that.
             pMSPaint.WaitForExit()
@@ -484,7 +484,7 @@ Partial Public Class GotABotClass
         sfdSaveFileDialog.Title = "Save a copy of the map"
         sfdSaveFileDialog.Filter = "BitMap Files(*.bmp)|*.bmp"
         intResult = sfdSaveFileDialog.ShowDialog()
-        If intResult <> vbCancel Then bmpMap.Save(sfdSaveFileDialog.FileName) 'User chose Yes.
+        If intResult <> vbCancel Then bmpMap.Save(sfdSaveFileDialog.FileName, Imaging.ImageFormat.Bmp) 'User chose Yes.
         subRedraw(tbpBotPose)
         Application.DoEvents()
     End Sub

@@ -15,8 +15,9 @@ Partial Public Class GotABotClass
 
         ' Padding guarantees the split yields at least two fields, so reading index 1 never goes
         ' out of range. For example, "800, 600" becomes "800, 600 , 640, 480", and only the first
-        ' two fields, 800 and 600, are read.
-        strResolution = strResolution & " , 640, 480"
+        ' two fields, 800 and 600, are read. An empty answer (Cancel) is not padded, so both reads
+        ' fail and the resolution stays as it was.
+        If strResolution <> "" Then strResolution = strResolution & " , 640, 480"
 
         Dim strResolutionArray() As String = strResolution.Split(","c)
         ticCameraResolution.X = Convert.ToInt16(strResolutionArray(0))

@@ -136,7 +136,7 @@ Public Class frmDebug
         ' again if the write fails.
         strToWrite = strCouldntWrite & strToWrite
         strCouldntWrite = ""
-        My.Computer.FileSystem.WriteAllText(My.Application.Info.DirectoryPath & "\GotABot_Log.txt", CStr(strToWrite & vbCrLf), True)
+        My.Computer.FileSystem.WriteAllText("GotABot_Log.txt", CStr(strToWrite & vbCrLf), True)
         Application.DoEvents()
         Exit Sub
 

@@ -270,7 +270,7 @@ Public Class frmLandMarkEdit
     End Sub
 
     Private Sub TextBoxnName_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBoxName.TextChanged
-        If ftnCheckText(TextBoxRecognized.Text) Then
+        If ftnCheckText(TextBoxName.Text) Then
             tlmLandMarkArray(CInt(UpDnLM.Value)).LandMarkName = TextBoxName.Text
             boolSettingsChanged = True
             boolValidtyRegionFocused = False
@@ -531,16 +531,16 @@ Public Class frmLandMarkEdit
         For intIndex = CInt(UpDnLM.Value) To 126
             tlmLandMarkArray(intIndex) = tlmLandMarkArray(intIndex + 1)
         Next
-        tlmLandMarkArray(126).LandMarkName = ""
-        tlmLandMarkArray(126).LandMarkLocation.X = 0
-        tlmLandMarkArray(126).LandMarkLocation.Y = 0
-        tlmLandMarkArray(126).intLandMarkHeight = 0
-        tlmLandMarkArray(126).LandMarkValidRegion.Height = 0
-        tlmLandMarkArray(126).LandMarkValidRegion.Width = 0
-        tlmLandMarkArray(126).LandMarkValidRegion.X = 0
-        tlmLandMarkArray(126).LandMarkValidRegion.Y = 0
-        tlmLandMarkArray(126).LandMarkRecognized = 0
-        tlmLandMarkArray(126).LandMarkValid = 0
+        tlmLandMarkArray(127).LandMarkName = ""
+        tlmLandMarkArray(127).LandMarkLocation.X = 0
+        tlmLandMarkArray(127).LandMarkLocation.Y = 0
+        tlmLandMarkArray(127).intLandMarkHeight = 0
+        tlmLandMarkArray(127).LandMarkValidRegion.Height = 0
+        tlmLandMarkArray(127).LandMarkValidRegion.Width = 0
+        tlmLandMarkArray(127).LandMarkValidRegion.X = 0
+        tlmLandMarkArray(127).LandMarkValidRegion.Y = 0
+        tlmLandMarkArray(127).LandMarkRecognized = 0
+        tlmLandMarkArray(127).LandMarkValid = 0
         subLM_Refresh()
         boolValidtyRegionFocused = False
     End Sub
@@ -568,7 +568,7 @@ Public Class frmLandMarkEdit
 
         Do
             intIndex += 1
-        Loop Until intIndex = UBound(tlmLandMarkArray) Or InStr(tlmLandMarkArray(intIndex).LandMarkName, txtBoxFind.Text) <> 0
+        Loop Until intIndex = UpDnLM.Maximum Or InStr(tlmLandMarkArray(intIndex).LandMarkName, txtBoxFind.Text) <> 0
         If InStr(tlmLandMarkArray(intIndex).LandMarkName, txtBoxFind.Text) <> 0 Then
             UpDnLM.Value = intIndex
             subLM_Refresh()
@@ -581,7 +581,7 @@ Public Class frmLandMarkEdit
         Do
             intIndex += 1
             ' Wraps past the last index to 0, so with 127 selected the next entry checked is 0.
-            If intIndex > UBound(tlmLandMarkArray) Then intIndex = 0
+            If intIndex > UpDnLM.Maximum Then intIndex = 0
         Loop Until intIndex = intCurrentLM Or InStr(tlmLandMarkArray(intIndex).LandMarkName, txtBoxFind.Text) <> 0
         If InStr(tlmLandMarkArray(intIndex).LandMarkName, txtBoxFind.Text) <> 0 Then
             UpDnLM.Value = intIndex

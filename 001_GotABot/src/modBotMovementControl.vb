@@ -144,6 +144,7 @@ Module modBotMovementControl
 
         ' Simulation returns before the shutdown check, so it runs even during shutdown.
         If boolSimulatedMovement Then
+            tbpStartingPose = tbpEstimatedPose
             Return ftnSimulatedExecuteMove(tbpEstimatedPose, strCommand)
         End If
 

@@ -61,6 +61,7 @@ Module modIF_Api1_Server
                 sListener.Bind(localEndPoint)
                 sListener.Listen(10)
                 AClientSocket = sListener.Accept()
+                sListener.Close()
                 AClientSocket.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, 1)
                 AClientSocket.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReceiveTimeout, 1000)
                 data = Nothing
@@ -168,6 +169,7 @@ Module modIF_Api2_Server
                 sListener.Bind(localEndPoint)
                 sListener.Listen(10)
                 AClientSocket = sListener.Accept()
+                sListener.Close()
                 AClientSocket.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, 1)
                 AClientSocket.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReceiveTimeout, 1000)
                 data = Nothing

@@ -182,7 +182,7 @@ Module modIF_BotTop
         ftnGetBattery = strStatusBotVoltage
         If ftnGetBattery = "   ??   " Then ftnSendCommand("play phrase 'No power'")
         If Not classGotAKinectClient.Connected And intCompassUncertainty = 4444 Then '4444 code for low Kinect battery level, reuse variable
-            sngLaptopBatteryPercent = Int(SystemInformation.PowerStatus.BatteryLifePercent) * 100 'Hack to save space on status bar. 
+            sngLaptopBatteryPercent = Int(SystemInformation.PowerStatus.BatteryLifePercent * 100) 'Hack to save space on status bar. 
             GotABotClass.subUpdateAllText(tbpBotPose)
         End If
         ftnTransmitGotAKinect("get laptop battery", "OK", 2000)

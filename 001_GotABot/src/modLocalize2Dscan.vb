@@ -194,11 +194,11 @@ Module modLocalize2Dscan
             End If
 
             'change uncertainty to help hone in on best solution
-            ftnPoseFrom2DscanOfFlatWall.LocationUncertainty.X = ftnInchesToMapUnits(6)
-            ftnPoseFrom2DscanOfFlatWall.LocationUncertainty.Y = ftnInchesToMapUnits(6)
+            ftnPoseFrom2DscanOfFlatWall.LocationUncertainty.X = ftnInchesToMapUnits(6) / sngGridSize
+            ftnPoseFrom2DscanOfFlatWall.LocationUncertainty.Y = ftnInchesToMapUnits(6) / sngGridSize
 
 
-            ftnPoseFrom2DscanOfFlatWall = ftnPoseFrom2DScan(tbpEstimatedPose, sngCorrelationFactorBest)
+            ftnPoseFrom2DscanOfFlatWall = ftnPoseFrom2DScan(ftnPoseFrom2DscanOfFlatWall, sngCorrelationFactorBest)
             ftnPoseFrom2DscanOfFlatWall = ftnMinPoseUncertainty(ftnPoseFrom2DscanOfFlatWall)
         End If
     End Function

@@ -288,7 +288,7 @@ Module modLocalizeVisualLMs
                 End If
                 If UBound(arrSubSubstr) >= 7 Then 'break to sub-sub-strings if the final part  contains at least 7 expected segments
                     If arrSubSubstr(6) = "Rotation" Then ' arrSubstr(1) containes the angle
-                        ftnDecodeRecognitionString.sngYRotation = ftnConvertTo360(Val(arrSubSubstr(7)))
+                        ftnDecodeRecognitionString.sngYRotation = ftnConvertTo360(CSng(Val(arrSubSubstr(7))))
 
                     Else
                         ftnDecodeRecognitionString.sngYRotation = 9999
@@ -547,7 +547,7 @@ Module modLocalizeVisualLMs
 
         ' Heading is the bearing to the landmark minus the raw pixel angle, without the
         ' camera-offset correction used elsewhere.
-        ftnPoseFromYRotation.Orientation = ftnConvertTo360((ftnP1ToP2Angle(ftnPoseFromYRotation.Location, tlmLandMark.LandMarkLocation) - ((ticCameraResolution.X / 2 - tirLandMark.intPixelX) / ticCameraResolution.X * sngCameraFOV)))
+        ftnPoseFromYRotation.Orientation = ftnConvertTo360(CSng(ftnP1ToP2Angle(ftnPoseFromYRotation.Location, tlmLandMark.LandMarkLocation) - ((ticCameraResolution.X / 2 - tirLandMark.intPixelX) / ticCameraResolution.X * sngCameraFOV)))
 
         ' check that the pose derived is valid
         If ftnLocationValidForLM(ftnPoseFromYRotation.Location, tlmLandMark, tbpReferencePose) And ftnLocationWithinPose(ftnPoseFromYRotation.Location, tbpReferencePose) Then

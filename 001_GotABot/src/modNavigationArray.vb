@@ -67,7 +67,6 @@ Module modNavigationArray
         Dim shortMapSizeY As Short
         Dim intMaxToothpickRange As Short
 
-        intMaxToothpickRange = intBufferSpaceMaxSize * sngGridSize
         shortMapSizeX = GotABotClass.Map_SizeX
         shortMapSizeY = GotABotClass.Map_SizeY
 
@@ -82,6 +81,7 @@ Module modNavigationArray
         If intBufferSpaceMaxSize = 0 Then
             intBufferSpaceMaxSize = 1
         End If
+        intMaxToothpickRange = intBufferSpaceMaxSize * sngGridSize
 
         For shortX = 0 To shortMapSizeX - 1
             For shortY = 0 To shortMapSizeY - 1

@@ -8,6 +8,7 @@ Module modNavigationPath
     ''' largest gap allowed between wave codes.
     ''' </summary>
     Const constNearWall As Integer = 512
+    Const constTimeOut As Integer = 1000   ' milliseconds, used only while SLAM runs
 
     Dim sngTurnAngle As Single
     Dim intMaxThreshold As Integer
@@ -309,7 +310,7 @@ Module modNavigationPath
             tmcNextLocation = tmcCurrentLocation
             tmcCurrentLocation = ftnFindLowestCostNeighbor(tmcNextLocation, boolNearWall)
             Call subDoEventsIfMainThread()
-        Loop Until (boolShutDown = True) Or (boolStop = True) Or ((boolSlam = True) And (Now > datetimeTimeOut)) Or (Abs(Abs(ftnConvertTo180(ftnP1ToP2Angle(tmcCurrentLocation, tmcNextLocation))) - sngOrientation) >= 4) Or (intPathArray(tmcCurrentLocation.X, tmcCurrentLocation.Y) < encodNearWallMax) Or (intPathArray(tmcCurrentLocation.X, tmcCurrentLocation.Y) >= intPathArray(tmcNextLocation.X, tmcNextLocation.Y)) Or ftnMapLocationsEqual(tmcCurrentLocation, tmcDestination)
+        Loop Until (boolShutDown = True) Or (boolStop = True) Or ((boolSlam = True) And (Now > datetimeTimeOut)) Or (Abs(ftnAngleDifference(ftnP1ToP2Angle(tmcNextLocation, tmcCurrentLocation), sngOrientation)) >= 4) Or (intPathArray(tmcCurrentLocation.X, tmcCurrentLocation.Y) < encodNearWallMax) Or (intPathArray(tmcCurrentLocation.X, tmcCurrentLocation.Y) >= intPathArray(tmcNextLocation.X, tmcNextLocation.Y)) Or ftnMapLocationsEqual(tmcCurrentLocation, tmcDestination)
         tmcNextLocation = tmcCurrentLocation
 
         Return tmcNextLocation

@@ -252,7 +252,7 @@ Module modObstacle
 
             'Set the tmcScanPoint and tmcEndOfCheckLine for the desired range scan vector (offset from center of the bot by intOffsetY)
             If intOffSetY < 0 Then
-                tmcScanPoint = ftnLocationFromLocation(tbpEstimatedPose.Location, ftnConvertTo360(tbpEstimatedPose.Orientation + 90), intOffSetY)
+                tmcScanPoint = ftnLocationFromLocation(tbpEstimatedPose.Location, ftnConvertTo360(tbpEstimatedPose.Orientation + 90), Math.Abs(intOffSetY))
             Else
                 tmcScanPoint = ftnLocationFromLocation(tbpEstimatedPose.Location, ftnConvertTo360(tbpEstimatedPose.Orientation - 90), Math.Abs(intOffSetY))
             End If
@@ -409,7 +409,7 @@ Module modObstacle
 
         For intRangerNumber = 1 To intHighestEnabledRangerNumber
             'Only check range finders that are enabled
-            If trfRangeFinders(intRangerNumber).boolEnable And sngFwdDistanceFromRangerToObstacle < ftnCmToMapUnits(70) And sngFwdDistanceFromRangerToObstacle <> 0 Then
+            If trfRangeFinders(intRangerNumber).boolEnable And trfRangeFinders(intRangerNumber).sngRange < ftnCmToMapUnits(70) And trfRangeFinders(intRangerNumber).sngRange <> 0 Then
 
                 trvThisRangerReading.sngRange = trfRangeFinders(intRangerNumber).sngRange
                 trvThisRangerReading.sngAngle = trfRangeFinders(intRangerNumber).intOrientation

@@ -9,6 +9,7 @@ Public Module modPublicDeclarations
     Public ticCameraResolution As typeImageCoordinate
     Public tmcDestination As typeMapCoordinate
     Public Const constDestinationCost As UShort = 4096
+    Public Const encodNearWallMax As UShort = constDestinationCost   ' lowest wavefront code that counts as reached
     Public Const constMaxPathCost As UShort = 60000
     Public tbpBotPose As typeBotPose
     Public intDrivingSequenceNumber As Short

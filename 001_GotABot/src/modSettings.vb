@@ -181,11 +181,7 @@ Public Module modSettings
         ' copied into the existing elements instead of replacing the array, so the global array
         ' keeps its own size.
         For intCount = 1 To 14
-            With trfRangeFinders(intCount)
-                .Angle = CType(objSettings.xml_trfRangeFinders(intCount), typeRangeFinder).Angle
-                .rngStatus = CType(objSettings.xml_trfRangeFinders(intCount), typeRangeFinder).rngStatus
-                .Value = CType(objSettings.xml_trfRangeFinders(intCount), typeRangeFinder).Value
-            End With
+            trfRangeFinders(intCount) = CType(objSettings.xml_trfRangeFinders(intCount), typeRangeFinder)
         Next
         ' The loop runs to the live array's bound, not the file's. Any index the file lacks raises
         ' an error, which is skipped, so that entry keeps its current value.
@@ -936,28 +932,16 @@ Public Module modSettings
                 .OrientationUncertainty = xml_tbpBotPose.OrientationUncertainty
             End With
             For intCount = 1 To 14
-                With trfRangeFinders(intCount)
-                    .Angle = CType(xml_trfRangeFinders(intCount), typeRangeFinder).Angle
-                    .rngStatus = CType(xml_trfRangeFinders(intCount), typeRangeFinder).rngStatus
-                    .Value = CType(xml_trfRangeFinders(intCount), typeRangeFinder).Value
-                End With
+                trfRangeFinders(intCount) = CType(xml_trfRangeFinders(intCount), typeRangeFinder)
             Next
             For intCount = 0 To UBound(intRangeCorrectionFactor)
                 intRangeCorrectionFactor(intCount) = xml_intRangeCorrectionFactor(intCount)
             Next
             For intCount = 0 To UBound(tlmLandMarkArray)
-                With tlmLandMarkArray(intCount)
-                    .Location = CType(xml_LandMark(intCount), typeLandMark).Location
-                    .Hits = CType(xml_LandMark(intCount), typeLandMark).Hits
-                    .Status = CType(xml_LandMark(intCount), typeLandMark).Status
-                End With
+                tlmLandMarkArray(intCount) = CType(xml_LandMark(intCount), typeLandMark)
             Next
             For intCount = 0 To UBound(tlm2DScanLandMarkArray)
-                With tlm2DScanLandMarkArray(intCount)
-                    .Location = CType(xml_RangeLandMark(intCount), typeLandMark).Location
-                    .Hits = CType(xml_RangeLandMark(intCount), typeLandMark).Hits
-                    .Status = CType(xml_RangeLandMark(intCount), typeLandMark).Status
-                End With
+                tlm2DScanLandMarkArray(intCount) = CType(xml_RangeLandMark(intCount), typeLandMark)
             Next
             boolPCVoice = xml_boolPCVoice
             boolShowMore = xml_boolShowMore

@@ -122,6 +122,41 @@ Module modThreadControl
     Private boolAPIActivity1 As Boolean = True
     Private boolAPIActivity2 As Boolean = True
 
+    ''' <summary>
+    ''' Creates each client, server and while-moving localizer and runs its loop on a background
+    ''' thread. Form1_Load calls this once, right after the settings are loaded.
+    ''' </summary>
+    Public Sub Start_Threads()
+        classNewAPI1Server = New modIF_Api1_Server.classAPI1Server
+        ftnStartThread(AddressOf modIF_Api1_Server.classAPI1Server.subMain)
+        classNewAPI2Server = New modIF_Api2_Server.classAPI2Server
+        ftnStartThread(AddressOf modIF_Api2_Server.classAPI2Server.subMain)
+        classNewER1Client = New modIF_ER1_AClient.classER1Client
+        ftnStartThread(AddressOf classNewER1Client.subMain)
+        classNewLocalRccClient = New modLocalRccClient.classLRCCClient
+        ftnStartThread(AddressOf classNewLocalRccClient.subMain)
+        classNewGotAGlyphClient = New modIF_GotAGlyph_AClient.classGotAGlyphClient
+        ftnStartThread(AddressOf classNewGotAGlyphClient.subMain)
+        classNewGotAKinectClient = New modIF_GotAKinect_AClient.classGotAKinectClient
+        GotAKinectMainThread = ftnStartThread(AddressOf classNewGotAKinectClient.MainGotAKinect)
+        classNewRoboRealmClient = New modIF_RoboRealm_AClient.classRoboRealmClient
+        ftnStartThread(AddressOf classNewRoboRealmClient.MainRoboRealm)
+        classNewLocalizeMovingVisual = New modLocalizeMovingVisual.classLocalizeMovingVisual
+        LocalizeMovingVisualMainThread = ftnStartThread(AddressOf classNewLocalizeMovingVisual.subLocalizeWhileMovingVisual_Top)
+        evntLocalizeMoving2Dscan = New modLocalizeMoving2Dscan.classLocalizeMoving2Dscan
+        LocalizeMoving2DscanMainThread = ftnStartThread(AddressOf evntLocalizeMoving2Dscan.subLocalizeWhileMoving2Dscan_Top)
+        classNewObstacleMoving = New modPreventCollisions.classObstacleMoving
+        ftnStartThread(AddressOf classNewObstacleMoving.subPreventCollisions)
+        classNewAddImageToQueue = New modImageRecognition.classAddImageToQueue
+        ftnStartThread(AddressOf classNewAddImageToQueue.subGetMoreRecognizedImages)
+    End Sub
+
+    Private Function ftnStartThread(ByVal tsLoop As ThreadStart) As Thread
+        ftnStartThread = New Thread(tsLoop)
+        ftnStartThread.IsBackground = True
+        ftnStartThread.Start()
+    End Function
+
     Public Sub subCheckForAPITimeout()
         subDoEventsIfMainThread()
 

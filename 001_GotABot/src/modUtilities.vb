@@ -212,7 +212,7 @@ Public Module modUtilities
         ' For example, 350 and 10 differ by 20.
         If Abs(ftnConvertTo180(ftnConvertTo360(intAngle1) - ftnConvertTo360(intAngle2))) <= intMaxDifference _
             Then Return True
-        If ftnConvertTo180(CType(Abs(ftnConvertTo180(intAngle1)), Int16) - ftnConvertTo180(CType(intAngle2, Int16))) <= intMaxDifference _
+        If Abs(ftnConvertTo180(CType(Abs(ftnConvertTo180(intAngle1)), Int16) - ftnConvertTo180(CType(intAngle2, Int16)))) <= intMaxDifference _
             Then Return True
         Return False
 
@@ -224,7 +224,7 @@ Public Module modUtilities
         ' Fractional degrees are rounded to whole degrees before the first test.
         If Abs(ftnConvertTo180(ftnConvertTo360(CType(sngAngle1, Int16)) - ftnConvertTo360(CType(sngAngle2, Int16)))) <= sngMaxDifference _
             Then Return True
-        If ftnConvertTo180(CType(Abs(ftnConvertTo180(sngAngle1)), Int16) - ftnConvertTo180(CType(sngAngle2, Int16))) <= sngMaxDifference _
+        If Abs(ftnConvertTo180(CType(Abs(ftnConvertTo180(sngAngle1)), Int16) - ftnConvertTo180(CType(sngAngle2, Int16)))) <= sngMaxDifference _
             Then Return True
         Return False
 

@@ -391,6 +391,7 @@ Module modApiIF
                 ' **********************************************************************************
                 ' **********************************************************************************
                 listener = listeningSocket.Accept()
+                listeningSocket.Close()
                 ' **********************************************************************************
                 ' *********************************************************************************
                 '
@@ -415,6 +416,7 @@ Module modApiIF
                     ' Receive the response from the remote device.
                     Threading.Thread.Sleep(50)
                     bytes = New [Byte](128) {}
+                    bytesRecd = 0
                     bytesRecd = listener.Receive(bytes)
                     dataPort = dataPort + System.Text.Encoding.ASCII.GetString(bytes, 0, bytesRecd)
                     ' receive and and append dataports until we get a cariage return \r Line feed \n String 

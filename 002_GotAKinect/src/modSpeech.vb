@@ -276,7 +276,7 @@ Module modSpeech
             Case "inches"
                 subVoiceCommandSendNow("command move", "i", boolVoiceCommandReady)
             Case "centimeters"
-                subVoiceCommandSendNow("command move ", "cm", boolVoiceCommandReady)
+                subVoiceCommandSendNow("command move ", " cm", boolVoiceCommandReady)
             ' Ends the current number, so the next digits start a new value instead of extending
             ' this one.
             Case "enter"
@@ -290,7 +290,7 @@ Module modSpeech
             Case "comma"
                 If InStr(strVoiceCommand, "move") <> 0 Then
                     Time_Out = Now.AddSeconds(15)
-                    strVoiceCommand &= " "
+                    strVoiceCommand &= ", "
                     intVoiceNumber = 0
                 Else
                     subVoiceError()
@@ -397,7 +397,7 @@ Module modSpeech
     ''' "three" gives 2 * 10 + 3 = 23.
     ''' </summary>
     Public Sub subUpdateVoiceNumber(ByVal intNumber As Int32)
-        subRemoveNumberFrom_strVoiceCommand(ftnDigitsToTrim)
+        If intVoiceNumber <> 0 Then subRemoveNumberFrom_strVoiceCommand(ftnDigitsToTrim)
         If intNumber < 10 Then
             If boolLastDigitWasDecade Then
                 intVoiceNumber = intVoiceNumber + intNumber
@@ -421,7 +421,7 @@ Module modSpeech
         ' The next word adds to the total only after a nonzero multiple of ten. So "twenty three"
         ' adds, while "one two" shifts left.
         boolLastDigitWasDecade = Int(intNumber / 10) * 10 = intNumber And intNumber <> 0
-        strVoiceCommand &= " " & intVoiceNumber
+        strVoiceCommand &= intVoiceNumber
     End Sub
     ''' <summary>
     ''' Returns how many trailing characters the current intVoiceNumber takes in strVoiceCommand.
