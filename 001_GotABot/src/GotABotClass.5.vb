@@ -269,13 +269,14 @@ Partial Public Class GotABotClass
     End Sub
 
     Private Sub mnuHelpContents_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuHelpContents.MouseUp
-        ' The path is relative, so the manual must be in the current working directory.
-        Process.Start("GotABot User Manual.pdf")
+        ' The path is relative, so the manual must be in the current working directory. Mono hands
+        ' a document to the desktop's opener only when it is named (xdg-open).
+        Process.Start("xdg-open", """GotABot User Manual.pdf""")
     End Sub
 
 
     Private Sub HelpToolStripButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles HelpToolStripButton.MouseUp
-        Process.Start("GotABot User Manual.pdf")
+        Process.Start("xdg-open", """GotABot User Manual.pdf""")
     End Sub
     Private Sub timerWatchDog_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timerWatchDog.Tick
         On Error Resume Next

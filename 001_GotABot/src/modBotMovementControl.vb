@@ -145,6 +145,7 @@ Module modBotMovementControl
         ' Simulation returns before the shutdown check, so it runs even during shutdown.
         If boolSimulatedMovement Then
             tbpStartingPose = tbpEstimatedPose
+            If strCommand <> "stop" Then intDrivingSequenceNumber = intDrivingSequenceNumber + 1
             Return ftnSimulatedExecuteMove(tbpEstimatedPose, strCommand)
         End If
 

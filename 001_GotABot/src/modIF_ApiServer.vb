@@ -72,6 +72,7 @@ Module modIF_Api1_Server
                     Dim bytesRec As Integer = 0
                     If AClientSocket.Poll(100000, SelectMode.SelectRead) Then
                         bytesRec = AClientSocket.Receive(bytes, bytes.Length, SocketFlags.None)
+                        If bytesRec = 0 Then Exit Do   ' readable with no data: the client has closed the connection
                     End If
                     If bytesRec > 0 Then
                         data = data & System.Text.Encoding.ASCII.GetString(bytes, 0, bytesRec)
@@ -180,6 +181,7 @@ Module modIF_Api2_Server
                     Dim bytesRec As Integer = 0
                     If AClientSocket.Poll(100000, SelectMode.SelectRead) Then
                         bytesRec = AClientSocket.Receive(bytes, bytes.Length, SocketFlags.None)
+                        If bytesRec = 0 Then Exit Do   ' readable with no data: the client has closed the connection
                     End If
                     If bytesRec > 0 Then
                         data = data & System.Text.Encoding.ASCII.GetString(bytes, 0, bytesRec)

@@ -88,24 +88,24 @@ Module modSpeechAPI
                 'play news then start up a browser and go there
             ElseIf InStr(strVoiceCommand, "fox news") <> 0 Then
                 ftnSendCommand("play phrase 'Starting fox news.'")
-                System.Diagnostics.Process.Start(" http://affiliates.foxnewsradio.com/radio/player.html")
+                System.Diagnostics.Process.Start("xdg-open", " http://affiliates.foxnewsradio.com/radio/player.html")
 
                 'play news then start up a browser and go there
             ElseIf InStr(strVoiceCommand, "npr news") <> 0 Then
                 ftnSendCommand("play phrase 'Starting n p r news.'")
-                System.Diagnostics.Process.Start("http://www.npr.org/player/v2/mediaPlayer.html?action=1&t=4&islist=false")
+                System.Diagnostics.Process.Start("xdg-open", "http://www.npr.org/player/v2/mediaPlayer.html?action=1&t=4&islist=false")
 
                 'play news then start up a browser and go there
             ElseIf InStr(strVoiceCommand, "bbc news") <> 0 Then
                 ftnSendCommand("play phrase 'Starting b b c news.'")
-                System.Diagnostics.Process.Start("http://tunein.com/radio/Newshour-(BBC)-p5/")
+                System.Diagnostics.Process.Start("xdg-open", "http://tunein.com/radio/Newshour-(BBC)-p5/")
 
                 'play news then start up a browser and go there
             ElseIf InStr(strVoiceCommand, "news") <> 0 Then
                 ' This is the fallback for any other phrase with "news"; the address comes from
                 ' strNewsURL.
                 ftnSendCommand("play phrase 'Starting news.'")
-                System.Diagnostics.Process.Start(strNewsURL)
+                System.Diagnostics.Process.Start("xdg-open", strNewsURL)
 
                 'get weather RSS
             ElseIf InStr(strVoiceCommand, "forecast") <> 0 Then

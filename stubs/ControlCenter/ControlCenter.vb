@@ -11,8 +11,9 @@
 '   ControlCenter_<port>_IR.txt       lines "N value"  IR sensors 1-3 for "sense all" and the "ir N" events (default 0)
 '   ControlCenter_<port>_Objects.txt  lines "name, pixelX, rangeCm[, rotationDeg]"  recognized objects, sent as
 '                                      object "name" 70 100 pixelX 200 rangeCm [Rotation deg]
-' Replies are single lines ended by CR LF: "OK", "OK <values>", "Error: ...". Moves and phrases finish at once; "move done" and
-' "play done" are reported on the next "events", whose reply lists the pending events, then the objects, then "OK".
+' Replies are single lines ended by CR LF: "OK", "OK <values>", "Error: ...". A move changes the pose at once; its "move done"
+' (and a phrase's "play done") is reported on the next "events", once the time it would take has passed (distance / linear velocity
+' or angle / angular velocity, 0.3 s a word, plus 0.25 s to start): that reply lists the pending events, the objects, then "OK".
 ' After "events" (until "clear") the object lines are also sent every second while the connection is idle.
 Imports System.Collections.Generic
 Imports System.Globalization
@@ -30,7 +31,10 @@ Module ControlCenter
 
     ' The robot: position in inches, heading in degrees (0 along +x, counter-clockwise positive).
     Private X As Double, Y As Double, Heading As Double
-    Private ReadOnly Pending As New List(Of String)
+    Private LinearVelocity As Double = 20    ' cm/s, from "set linear velocity N"
+    Private AngularVelocity As Double = 30   ' degrees/s, from "set angular velocity N"
+    ' Events not yet reported ("move done", "play done") and when each is due: the time the move or phrase would take.
+    Private ReadOnly Pending As New List(Of KeyValuePair(Of String, DateTime))
     Private SpeakOn As Boolean = True
     Private ObjectsOn As Boolean
     Private IrOn As Boolean
@@ -77,7 +81,6 @@ Module ControlCenter
                             Dim reply As String = Handle(line, loggedIn)
                             Dim shown As String = If(line.StartsWith("login", StringComparison.OrdinalIgnoreCase), "Login ********", line)
                             Console.WriteLine("ControlCenter: " & shown & " -> " & reply.Replace(vbCrLf, " | "))
-                            If Environment.GetEnvironmentVariable("CC_DELAY") IsNot Nothing Then Thread.Sleep(CInt(Environment.GetEnvironmentVariable("CC_DELAY")))
                             sock.Send(Encoding.ASCII.GetBytes(reply & vbCrLf))
                             lastCommand = DateTime.Now
                         End If
@@ -91,7 +94,10 @@ Module ControlCenter
                     SyncLock Gate
                         If EventsOn AndAlso ObjectsOn Then pushed = ObjectLines(FileName("Objects"))
                     End SyncLock
-                    If pushed <> "" Then sock.Send(Encoding.ASCII.GetBytes(pushed))
+                    If pushed <> "" Then
+                        sock.Send(Encoding.ASCII.GetBytes(pushed))
+                        Console.WriteLine("ControlCenter: sent objects: " & pushed.Replace(vbCrLf, " | "))
+                    End If
                 End If
             Loop
         Catch ex As SocketException
@@ -116,10 +122,27 @@ Module ControlCenter
         End If
         If Not loggedIn Then Return "Error: not logged in, please login"
 
+        If cmd = "events" Then
+            ' Wait, outside the lock, until the pending moves and phrases are done.
+            Dim due As DateTime = DateTime.Now
+            SyncLock Gate
+                For Each e As KeyValuePair(Of String, DateTime) In Pending
+                    If e.Value > due Then due = e.Value
+                Next
+            End SyncLock
+            Dim wait As Double = (due - DateTime.Now).TotalMilliseconds
+            If wait > 0 Then Thread.Sleep(CInt(wait))
+        End If
+
         SyncLock Gate
             Select Case cmd
                 Case "set"
-                    Return If(words.Length > 2, "OK", "Error: set needs a setting and a value")
+                    If words.Length < 3 Then Return "Error: set needs a setting and a value"
+                    If arg2 = "velocity" AndAlso words.Length > 3 AndAlso Val(words(3)) > 0 Then
+                        If arg1 = "linear" Then LinearVelocity = Val(words(3))
+                        If arg1 = "angular" Then AngularVelocity = Val(words(3))
+                    End If
+                    Return "OK"
                 Case "sense"
                     Select Case arg1
                         Case "objects" : ObjectsOn = (arg2 <> "off")
@@ -140,6 +163,8 @@ Module ControlCenter
                 Case "move"
                     Return Move(words)
                 Case "stop"
+                    ' A stopped move is not reported done.
+                    Pending.RemoveAll(Function(e) e.Key = "move done")
                     Return "OK"
                 Case "position"
                     ' GotABot splits this on spaces and wants exactly: OK x y heading (x and y in cm).
@@ -165,13 +190,14 @@ Module ControlCenter
                     If phrase.StartsWith("phrase", StringComparison.OrdinalIgnoreCase) Then phrase = phrase.Substring(6).Trim()
                     phrase = phrase.Trim("'"c)
                     If SpeakOn Then Console.WriteLine("ControlCenter: says """ & phrase & """")
-                    Pending.Add("play done")
+                    Dim seconds As Double = 0.25 + 0.3 * phrase.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries).Length
+                    Pending.Add(New KeyValuePair(Of String, DateTime)("play done", DateTime.Now.AddSeconds(seconds)))
                     Return "OK"
                 Case "events"
                     EventsOn = True
                     Dim reply As New StringBuilder()
-                    For Each e As String In Pending
-                        reply.Append(e & vbCrLf)
+                    For Each e As KeyValuePair(Of String, DateTime) In Pending
+                        reply.Append(e.Key & vbCrLf)
                     Next
                     Pending.Clear()
                     If IrOn Then
@@ -188,7 +214,7 @@ Module ControlCenter
         End SyncLock
     End Function
 
-    ' "move N i|in|inch|inches|cm" drives along the heading, "move N degrees" turns; done at once, "move done" goes to the next events.
+    ' "move N i|in|inch|inches|cm" drives along the heading, "move N degrees" turns; the pose changes at once.
     Private Function Move(words() As String) As String
         If words.Length < 3 Then Return "Error: move needs a distance and a unit"
         Dim amount As Double = Val(words(1))
@@ -199,15 +225,17 @@ Module ControlCenter
             Case "degrees", "degree", "deg"
                 Heading = (Heading + amount) Mod 360
                 If Heading < 0 Then Heading += 360
-                Pending.Add("move done")
-                Console.WriteLine("ControlCenter: pose " & Num(X) & " " & Num(Y) & " in, " & Num(Heading) & " deg")
-                Return "OK"
+                Return Moved(Math.Abs(amount) / AngularVelocity)
             Case Else
                 Return "Error: unknown unit " & words(2)
         End Select
         X += amount * Math.Cos(Heading * Math.PI / 180)
         Y += amount * Math.Sin(Heading * Math.PI / 180)
-        Pending.Add("move done")
+        Return Moved(Math.Abs(amount) * 2.54 / LinearVelocity)
+    End Function
+
+    Private Function Moved(seconds As Double) As String
+        Pending.Add(New KeyValuePair(Of String, DateTime)("move done", DateTime.Now.AddSeconds(0.25 + seconds)))
         Console.WriteLine("ControlCenter: pose " & Num(X) & " " & Num(Y) & " in, " & Num(Heading) & " deg")
         Return "OK"
     End Function
