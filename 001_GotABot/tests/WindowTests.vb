@@ -1,0 +1,69 @@
+Imports System.Reflection
+Imports Xunit
+
+' The Landmark editor's Delete, Find and Next, and the debug window's log file.
+<Collection("GotABot")>
+Public Class WindowTests
+    Private ReadOnly frmLM As frmLandMarkEdit
+
+    Public Sub New()
+        subOpenShippedMap()
+        frmLM = GotABot.My.MyProject.Forms.frmLandMarkEdit
+        For intIndex As Integer = 0 To UBound(tlmLandMarkArray)
+            tlmLandMarkArray(intIndex) = New typeLandMark
+            tlmLandMarkArray(intIndex).LandMarkName = ""
+        Next
+    End Sub
+
+    Private Sub subClick(ByVal strHandler As String)
+        GetType(frmLandMarkEdit).GetMethod(strHandler, BindingFlags.Instance Or BindingFlags.NonPublic) _
+            .Invoke(frmLM, New Object() {Nothing, EventArgs.Empty})
+    End Sub
+
+    <Fact>
+    Public Sub DeleteShiftsTheLastEntryDownAndBlanksTheTop()
+        tlmLandMarkArray(5).LandMarkName = "Gone"
+        tlmLandMarkArray(127).LandMarkName = "Last"
+        frmLM.UpDnLM.Value = 5
+        subClick("butDeleteLM_Click")
+        Assert.Equal("Last", tlmLandMarkArray(126).LandMarkName)
+        Assert.Equal("", tlmLandMarkArray(127).LandMarkName)
+    End Sub
+
+    <Fact>
+    Public Sub FindAndNextStayWithinTheEditorsRange()
+        tlmLandMarkArray(3).LandMarkName = "Needle"
+        tlmLandMarkArray(128).LandMarkName = "Needle out of range"
+        frmLM.UpDnLM.Value = 0
+        frmLM.txtBoxFind.Text = "out of range"
+        Assert.Equal(0D, frmLM.UpDnLM.Value)
+        frmLM.txtBoxFind.Text = "Needle"
+        Assert.Equal(3D, frmLM.UpDnLM.Value)
+        frmLM.UpDnLM.Value = 127
+        subClick("picNext_Click")
+        Assert.Equal(3D, frmLM.UpDnLM.Value)
+    End Sub
+
+    <Fact>
+    Public Sub NameIsKeptWhateverTheRecognizedBoxHolds()
+        frmLM.UpDnLM.Value = 4
+        frmLM.TextBoxRecognized.Text = ""
+        frmLM.TextBoxName.Text = "Door"
+        Assert.Equal("Door", tlmLandMarkArray(4).LandMarkName)
+    End Sub
+
+    <Fact>
+    Public Sub LogIsWrittenInTheWorkingDirectory()
+        Dim strFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "GotABotLogTest")
+        IO.Directory.CreateDirectory(strFolder)
+        IO.File.Delete(IO.Path.Combine(strFolder, "GotABot_Log.txt"))
+        Dim strSaved As String = Environment.CurrentDirectory
+        Environment.CurrentDirectory = strFolder
+        Try
+            GotABot.My.MyProject.Forms.frmDebug.subWriteStrToLogFile("log line for the test")
+            Assert.Contains("log line for the test", IO.File.ReadAllText(IO.Path.Combine(strFolder, "GotABot_Log.txt")))
+        Finally
+            Environment.CurrentDirectory = strSaved
+        End Try
+    End Sub
+End Class
