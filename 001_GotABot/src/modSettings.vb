@@ -177,9 +177,9 @@ Public Module modSettings
         ' that converts to 9 inches gives 32 - 9 - 0.5 = 22.5.
         byteNoGoNearWallSpaceThreshold = (32 - ftnMapUnitsToInches(sngBotRadius)) - 0.5
         tbpBotPose = objSettings.xml_tbpBotPose
-        ' Only indices 1 to 14 are copied; index 0 of trfRangeFinders is never loaded. Fields are
-        ' copied into the existing elements instead of replacing the array, so the global array
-        ' keeps its own size.
+        ' Only indices 1 to 14 are copied; index 0 of trfRangeFinders is never loaded. Each element
+        ' is copied whole into the existing array instead of replacing the array, so the global
+        ' array keeps its own size.
         For intCount = 1 To 14
             trfRangeFinders(intCount) = CType(objSettings.xml_trfRangeFinders(intCount), typeRangeFinder)
         Next
@@ -189,7 +189,7 @@ Public Module modSettings
             intRangeCorrectionFactor(intCount) = objSettings.xml_intRangeCorrectionFactor(intCount)
         Next
         ' The landmark arrays are replaced by the deserialized arrays themselves, unlike the range
-        ' finders, which are copied field by field.
+        ' finders, which are copied element by element.
         tlmLandMarkArray = objSettings.xml_LandMark
         tlm2DScanLandMarkArray = objSettings.xml_RangeLandMark
         boolPCVoice = objSettings.xml_boolPCVoice
