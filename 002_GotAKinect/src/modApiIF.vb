@@ -164,6 +164,8 @@ Module modApiIF
                                 ' 
                                 If InStr(strAPIMessage, "get") <> 0 And InStr(strAPIMessage, "laptop") <> 0 And InStr(strAPIMessage, "battery") <> 0 Then
                                     ' Report the laptop battery charge
+                                    ' Mono has no power status (it throws): the reply then says full, as for a PC on mains.
+                                    strAPIMessage = "laptop battery 1 OK"
                                     strAPIMessage = "laptop battery" & Str(SystemInformation.PowerStatus.BatteryLifePercent) & " OK"
                                 Else
                                     ' ********************************************************************

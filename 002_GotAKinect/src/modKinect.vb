@@ -253,9 +253,10 @@ Module modKinect
 
 
                 Dim sngDepthLookupScale As Single = CSng(640 / intNumberScanVectors)
-                ' 204800 = 320 * 640, the first pixel of row 320 in a 640-wide frame. Example:
-                ' with 64 vectors the offset is 204800 - 5 = 204795, and the scale is 10.
-                Dim sngDepthIndexOffset As Integer = CInt(204800 - 320 / intNumberScanVectors)
+                ' 204800 = 320 * 640, the first pixel of row 320 in a 640-wide frame. Each sample is
+                ' the middle of its sector of the row. Example: with 64 vectors the offset is 204800 +
+                ' 5 = 204805, and the scale is 10.
+                Dim sngDepthIndexOffset As Integer = CInt(204800 + 320 / intNumberScanVectors)
                 Dim strTemp As String
 
 
@@ -271,8 +272,8 @@ Module modKinect
                         ' sample the depth across the frame
                         For sngA = 0 To intNumberScanVectors - 1
                             ' The array is filled from the end, so slot 0 holds the rightmost
-                            ' sample. Example with 64 vectors: a=63 reads index 204795 + 630 =
-                            ' 205425, which is row 320, column 625.
+                            ' sample. Example with 64 vectors: a=63 reads index 204805 + 630 =
+                            ' 205435, which is row 320, column 635.
                             intScanVectors(intNumberScanVectors - sngA - 1) = pixelData(Int(sngDepthIndexOffset + sngA * sngDepthLookupScale)).Depth
                         Next sngA
                         Application.DoEvents()
@@ -528,8 +529,8 @@ Module modKinect
                 DepthImageFrame.CopyDepthImagePixelDataTo(pixelData)
 
                 For intA = 0 To intNumberScanVectors - 1
-                    ' Same sampling as the depth handler. With 64 vectors, index = 204800 + 10a -
-                    ' 5, the same as 204795 + 10a there.
+                    ' The depth handler's sampling less a half step. With 64 vectors, index = 204800 +
+                    ' 10a - 5, where the depth handler reads 204805 + 10a.
                     intScanVectors(intNumberScanVectors - intA - 1) = _
                                             pixelData(Int(204800 + intA _
                                             * 640 / intNumberScanVectors _
@@ -577,11 +578,11 @@ Module modKinect
         tv4AccelerometerDistance.Y = tv4AccelerometerDistance.Y + sngInc * dblZ
         ' 980.6 converts g to cm/s².
         tv4AccelerometerDistance.Z = tv4AccelerometerDistance.Z _
-                                + 980.6 * (tv4AccelerometerDistance.Y + dblZ * sngIncSqr)
+                                + 980.6 * (tv4AccelerometerDistance.Y * sngInc + dblZ * sngIncSqr)
         'X = 1/2 * A * T^2 + V * T     where X and W are distance and velocity
         tv4AccelerometerDistance.W = tv4AccelerometerDistance.W + sngInc * dblX
         tv4AccelerometerDistance.X = tv4AccelerometerDistance.X _
-                                + 980.6 * (tv4AccelerometerDistance.W + dblX * sngIncSqr)
+                                + 980.6 * (tv4AccelerometerDistance.W * sngInc + dblX * sngIncSqr)
 
         ftnAccelerometerDistance = tv4AccelerometerDistance
 
