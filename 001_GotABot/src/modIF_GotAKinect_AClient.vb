@@ -485,6 +485,9 @@ Module modIF_GotAKinect_AClient
 
                     ' Read data from the remote device.
                     numberOfBytesRead = ReceiveClientSoc.EndReceive(ar)
+                    ' No bytes: GotAKinect closed the link (it drops a client silent for 5 s), so
+                    ' the main loop connects again.
+                    If numberOfBytesRead = 0 Then boolErrorDetected = True
 
                     'If error detected in sockets, stop contacting server, clear the buffer
                     If boolErrorDetected = False Then
