@@ -91,6 +91,10 @@ Module modIF_BotTop
 
             strCommand = "move" & " " & CStr(sngResult) & " " & strParsedText(2)
             If boolEnableLocalizationWhileMoving Then subStartImageRecognition()
+            ' A reply left over from an earlier timed-out wait (e.g. the bumper check during the last
+            ' move) would pass for this move's "OK" at once, and the next command would then replace
+            ' the move before it is sent: drop it first.
+            ftnGetER1Response(0)
            
             ftnER1_Communicate(strCommand, "OK", 2000)
             timeMoveCommandSent = Now
