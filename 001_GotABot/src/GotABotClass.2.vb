@@ -211,6 +211,9 @@ Partial Public Class GotABotClass
         End If
 
         Me.Refresh()
+        ' Under Mono the form's Refresh leaves the map's repaint queued; painted later it would
+        ' wipe the marks drawn below, so the map is painted now.
+        myMap.Update()
 
         subDrawBot(tbpBotPose)
 

@@ -107,6 +107,9 @@ Partial Public Class GotABotClass
             subDrawDestination(tmcDestination)
             ftnSendCommand("play phrase 'Searching for path!'")
             boolDock = False
+            ' Mono keeps the mouse captured by the map until this handler returns, so the first
+            ' click on Stop or Pause during the drive would come back to the map.
+            myMap.Capture = False
             subDriveToDestination_Top(tmcDestination)
         ElseIf (frmLandMarkEdit.Visible) And (frmLandMarkEdit.boolLocationFocused) And (boolMouseDown) Then
             Dim tmcLMLocation As typeMapCoordinate

@@ -178,7 +178,7 @@ Partial Public Class GotABotClass
         subRedraw(tbpBotPose)
     End Sub
 
-    Private Sub mnuEnableLocalRR_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEnableLocalRR.MouseUp
+    Private Sub mnuEnableLocalRR_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEnableLocalRR.Click
         mnuEnableLocalRR.Checked = Not mnuEnableLocalRR.Checked
         boolEnableLocalRR = mnuEnableLocalRR.Checked
         frmLandMarkEdit.picLmLoad()
@@ -209,7 +209,7 @@ Partial Public Class GotABotClass
     End Sub
 
 
-    Private Sub mnuEnableAVM_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEnableAVM.MouseUp
+    Private Sub mnuEnableAVM_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEnableAVM.Click
         mnuEnableAVM.Checked = Not mnuEnableAVM.Checked
         boolEnableAVM = mnuEnableAVM.Checked
         boolSettingsChanged = True
@@ -279,7 +279,7 @@ Partial Public Class GotABotClass
 
     End Sub
 
-    Private Sub mnuDock_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDock.MouseUp
+    Private Sub mnuDock_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDock.Click
         On Error Resume Next
 
         ' The check mark drives boolDock. Docking starts only when the item is turned on; turning
@@ -289,6 +289,9 @@ Partial Public Class GotABotClass
         If boolDock = True Then
             ' The menu is closed before docking begins.
             mnuTools.HideDropDown()
+            ' Under Mono the closed menu keeps the mouse captured while this item's Click runs, and
+            ' the first click on Stop or Pause during docking would go to the menu.
+            mnuTools.DropDown.Capture = False
             frmDock.subDock()
         End If
 
@@ -444,7 +447,7 @@ Partial Public Class GotABotClass
 
     End Sub
 
-    Private Sub mnuER1Selected_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuER1Selected.MouseUp
+    Private Sub mnuER1Selected_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuER1Selected.Click
         On Error Resume Next
         mnuER1Selected.Checked = Not mnuER1Selected.Checked
         boolER1Selected = mnuER1Selected.Checked
@@ -469,7 +472,7 @@ Partial Public Class GotABotClass
 
     End Sub
 
-    Private Sub mnuEnableEvolutionIRs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEnableEvolutionIRs.MouseUp
+    Private Sub mnuEnableEvolutionIRs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEnableEvolutionIRs.Click
         On Error Resume Next
         mnuEnableEvolutionIRs.Checked = Not mnuEnableEvolutionIRs.Checked
         boolEnableEvolutionIR_ER1 = mnuEnableEvolutionIRs.Checked

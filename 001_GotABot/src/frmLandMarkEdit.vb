@@ -244,7 +244,8 @@ Public Class frmLandMarkEdit
         If boolEnableGotAGlyph Then
             If Dir(".\GotAGlyph\Glyphs\" & TextBoxName.Text & ".gif") <> "" Then
                 picLandMark.Visible = True
-                LmImage = Image.FromFile(".\GotAGlyph\Glyphs\" & TextBoxName.Text & ".gif")
+                ' Image.FromFile gets no help from MONO_IOMAP, so this path is built for the running system.
+                LmImage = Image.FromFile(IO.Path.Combine("GotAGlyph", "Glyphs", TextBoxName.Text & ".gif"))
                 picLandMark.Image = LmImage
             End If
         End If
@@ -298,7 +299,7 @@ Public Class frmLandMarkEdit
         End If
     End Sub
 
-    Private Sub UpDnLocX_MouseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnLocX.MouseClick
+    Private Sub UpDnLocX_MouseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnLocX.MouseUp
         On Error Resume Next
         If ftnCheckText(UpDnLocX.Text) Then
             UpDnLocX.Value = CInt(Int(CInt(Val(UpDnLocX.Text))))
@@ -324,7 +325,7 @@ Public Class frmLandMarkEdit
         End If
     End Sub
 
-    Private Sub UpDnLocY_MouseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnLocY.MouseClick
+    Private Sub UpDnLocY_MouseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnLocY.MouseUp
         On Error Resume Next
         If ftnCheckText(UpDnLocY.Text) Then
             UpDnLocY.Value = CInt(Int(CInt(Val(UpDnLocY.Text))))
@@ -350,7 +351,7 @@ Public Class frmLandMarkEdit
         End If
     End Sub
 
-    Private Sub UpDnHeight_MouseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnHeight.MouseClick
+    Private Sub UpDnHeight_MouseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnHeight.MouseUp
         On Error Resume Next
         If ftnCheckText(UpDnHeight.Value) Then
             UpDnHeight.Value = CInt(Int(CInt(Val(UpDnHeight.Text))))
@@ -375,7 +376,7 @@ Public Class frmLandMarkEdit
         End If
     End Sub
 
-    Private Sub UpDnValidX_MouseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnValidX.MouseClick
+    Private Sub UpDnValidX_MouseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnValidX.MouseUp
         On Error Resume Next
         If ftnCheckText(UpDnValidX.Text) Then
             UpDnValidX.Value = CInt(Int(CInt(Val(UpDnValidX.Text))))
@@ -401,7 +402,7 @@ Public Class frmLandMarkEdit
         End If
     End Sub
 
-    Private Sub UpDnValidY_MouseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnValidY.MouseClick
+    Private Sub UpDnValidY_MouseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnValidY.MouseUp
         On Error Resume Next
         If ftnCheckText(UpDnValidY.Text) Then
             UpDnValidY.Value = CInt(Int(CInt(Val(UpDnValidY.Text))))
@@ -428,7 +429,7 @@ Public Class frmLandMarkEdit
         End If
     End Sub
 
-    Private Sub UpDnValidHeigh_MouseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnValidHeight.MouseClick
+    Private Sub UpDnValidHeigh_MouseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnValidHeight.MouseUp
         On Error Resume Next
         If ftnCheckText(UpDnValidHeight.Text) Then
             UpDnValidHeight.Value = CInt(Int(CInt(Val(UpDnValidHeight.Text))))
@@ -454,7 +455,7 @@ Public Class frmLandMarkEdit
         End If
     End Sub
 
-    Private Sub UpDnValidWidth_MouseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnValidWidth.MouseClick
+    Private Sub UpDnValidWidth_MouseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnValidWidth.MouseUp
         On Error Resume Next
         If ftnCheckText(UpDnValidWidth.Text) Then
             UpDnValidWidth.Value = CInt(Int(CInt(Val(UpDnValidWidth.Text))))
