@@ -285,11 +285,14 @@ Module modAPICommands
          Or boolStop = True Or boolShutDown = True
 
             tmcLoopLocationPrevious = tmcLoopLocation
+            Dim shtOrientationPrevious As Short = tbpBotPose.Orientation
 
             tmcLoopLocation = ftnFindTurnLocation(tmcLoopLocationPrevious, pathToDestination)
             tbpBotPose.Location.X = tmcLoopLocation.X
             tbpBotPose.Location.Y = tmcLoopLocation.Y
             tbpBotPose.Orientation = ftnP1ToP2Angle(tmcLoopLocation, ftnFindLowestCostNeighbor(tmcLoopLocation, pathToDestination))
+            ' Neither moved nor turned: every further pass would find the same, so no path goes on.
+            If ftnMapLocationsEqual(tmcLoopLocation, tmcLoopLocationPrevious) And tbpBotPose.Orientation = shtOrientationPrevious Then Exit Do
 
             strAPIMessage = strAPIMessage & " " _
                             & tmcLoopLocation.X & "  " _
