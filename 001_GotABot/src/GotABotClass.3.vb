@@ -286,18 +286,18 @@ Partial Public Class GotABotClass
     End Sub
 
     ''' <summary>
-    ''' Turns the screen mouse position into a map cell. The form, picture box, padding, margin and
-    ''' fixed offsets are subtracted, then the result is divided by the zoom. At zoom 2, a 200 pixel
+    ''' Turns the screen mouse position into a map cell. The pointer is taken on the picture box
+    ''' (window frame or none), less its padding, then divided by the zoom. At zoom 2, a 200 pixel
     ''' offset gives cell 100. The result is always clamped to the map array limits.
     ''' </summary>
     Private Function ftnMouseToMapPosition() As typeMapCoordinate
         'return as the bot position the pixel coordinates from the top left
         If InStr(Environment.OSVersion().ToString, "6.2") Then
-            ftnMouseToMapPosition.X = (MousePosition.X - Location.X - myMap.Location.X - myMap.Padding.Left - myMap.Margin.Left - 8) / sngZoom 'get offset X
-            ftnMouseToMapPosition.Y = (MousePosition.Y - Location.Y - myMap.Location.Y - myMap.Padding.Top - myMap.Margin.Top - 19 - 10) / sngZoom 'Main Form - Panel - Picture Box
+            ftnMouseToMapPosition.X = (myMap.PointToClient(MousePosition).X - myMap.Padding.Left) / sngZoom 'get offset X
+            ftnMouseToMapPosition.Y = (myMap.PointToClient(MousePosition).Y - myMap.Padding.Top) / sngZoom 'pointer on the Picture Box
         Else
-            ftnMouseToMapPosition.X = (MousePosition.X - Location.X - myMap.Location.X - myMap.Padding.Left - myMap.Margin.Left - 8) / sngZoom 'get offset X
-            ftnMouseToMapPosition.Y = (MousePosition.Y - Location.Y - myMap.Location.Y - myMap.Padding.Top - myMap.Margin.Top - 19 - 10) / sngZoom 'Main Form - Panel - Picture Box
+            ftnMouseToMapPosition.X = (myMap.PointToClient(MousePosition).X - myMap.Padding.Left) / sngZoom 'get offset X
+            ftnMouseToMapPosition.Y = (myMap.PointToClient(MousePosition).Y - myMap.Padding.Top) / sngZoom 'pointer on the Picture Box
         End If
         ftnMouseToMapPosition = ftnCheckMapArrayLimits(ftnMouseToMapPosition)
     End Function

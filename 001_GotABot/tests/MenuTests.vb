@@ -78,8 +78,7 @@ Public Class MenuTests
         boolSimulatedMovement = True
         tbpBotPose = ftnPose(60, 45, 0)
         ' The pointer is put where ftnMouseToMapPosition reads the bot's own cell, so the drive is short.
-        Cursor.Position = New Drawing.Point(frm.Location.X + frm.myMap.Location.X + frm.myMap.Margin.Left + 8 + CInt(60 * sngZoom),
-                                            frm.Location.Y + frm.myMap.Location.Y + frm.myMap.Margin.Top + 29 + CInt(45 * sngZoom))
+        subPointAtCell(frm, 60, 45)
         frm.mnuPlaceDestination.Checked = True
         frm.myMap.Capture = True
         Try
@@ -89,6 +88,28 @@ Public Class MenuTests
             frm.myMap.Capture = False
             boolSimulatedMovement = False
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' A click on a map cell places the bot on that cell, whatever frame the window has.
+    ''' </summary>
+    <Fact>
+    Public Sub MapClickPlacesTheBotOnTheCellUnderThePointer()
+        Dim frm As GotABotClass = GotABot.My.MyProject.Forms.GotABotClass
+        tbpBotPose = ftnPose(60, 45, 0)
+        subPointAtCell(frm, 64, 52)
+        frm.mnuPlaceBot.Checked = True
+        Try
+            frm.myMap_Click(frm.myMap, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
+            Assert.Equal(ftnLocation(64, 52), tbpBotPose.Location)
+        Finally
+            frm.mnuPlaceBot.Checked = False
+        End Try
+    End Sub
+
+    Private Sub subPointAtCell(ByVal frm As GotABotClass, ByVal intX As Integer, ByVal intY As Integer)
+        Cursor.Position = frm.myMap.PointToScreen(New Drawing.Point(frm.myMap.Padding.Left + CInt(intX * sngZoom),
+                                                                    frm.myMap.Padding.Top + CInt(intY * sngZoom)))
     End Sub
 
     ''' <summary>
