@@ -15,6 +15,7 @@ Module modRSS_Reader
         Dim rssXml As New XmlDocument
         rssXml.XmlResolver = Nothing
         rssXml.Load(rssData)
+        rssResponse.Close()
         ' Writes a copy of the feed into the current working directory on every call, replacing
         ' the previous one.
         rssXml.Save("weather.xml")

@@ -356,7 +356,7 @@ Partial Public Class GotABotClass
         intResult = sfdSaveFileDialog.ShowDialog()
 
         If intResult <> vbCancel Then SaveSettings(sfdSaveFileDialog.FileName) 'User chose Yes.
-        boolSettingsChanged = False
+        If intResult <> vbCancel Then boolSettingsChanged = False
         System.GC.Collect()
         subRedraw(tbpBotPose)
         Application.DoEvents()
@@ -471,7 +471,7 @@ Partial Public Class GotABotClass
         Application.DoEvents()
     End Sub
 
-    Public Sub mnuOpenMap_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuOpen.MouseUp
+    Public Sub mnuOpenMap_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuOpen.Click
         On Error Resume Next
         Dim intResult As Integer
         OpenFD.Title = "Open a New Map"

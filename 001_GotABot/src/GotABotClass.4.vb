@@ -15,10 +15,13 @@ Partial Public Class GotABotClass
     ''' </summary>
     Sub subOpenMap(ByVal strFileName As String)
         On Error Resume Next
+        Dim imgNew As Image = Image.FromFile(strFileName)
+        ' A missing file, or one that is not an image, leaves the map shown as it was.
+        If imgNew Is Nothing Then Exit Sub
         imgMap.Dispose()
         bmpMap.Dispose()
 
-        imgMap = Image.FromFile(strFileName)
+        imgMap = imgNew
         ' The control is sized from the zoom first. sngZoom is then recomputed from the rounded
         ' integer height, so drawing uses the scale actually shown. Example: a 333 px map at zoom
         ' 1.5 gives a height of 499.5, stored as 500, so sngZoom becomes 500/333, about 1.5015.
@@ -39,7 +42,9 @@ Partial Public Class GotABotClass
         myMap.Image = imgMap
         ' This is a second load of the same file, scaled to the image's own pixel size. It is kept
         ' apart from imgMap, which stays attached to the display control.
-        bmpMap = New Bitmap(Image.FromFile(strFileName), Map_SizeX, Map_SizeY)
+        Using imgFile As Image = Image.FromFile(strFileName)
+            bmpMap = New Bitmap(imgFile, Map_SizeX, Map_SizeY)
+        End Using
         Me.Refresh()
         ' While SLAM is active, the navigation array is not rebuilt from the loaded image.
         If boolSlam = False Then

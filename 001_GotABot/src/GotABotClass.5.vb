@@ -56,7 +56,7 @@ Partial Public Class GotABotClass
         If strTravel <> "" And IsNumeric(strTravel) Then
             sngMaxTravel = Convert.ToSingle(strTravel)
         End If
-
+        boolSettingsChanged = True
         subRedraw(tbpBotPose)
     End Sub
     Private Sub mnuAcceleration_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuBotAcceleration.MouseUp

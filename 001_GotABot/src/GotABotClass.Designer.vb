@@ -157,7 +157,7 @@ Partial Class GotABotClass
         Me.mnuLoadSettings.Image = CType(resources.GetObject("mnuLoadSettings.Image"), System.Drawing.Image)
         Me.mnuLoadSettings.ImageTransparentColor = System.Drawing.Color.Magenta
         Me.mnuLoadSettings.Name = "mnuLoadSettings"
-        Me.mnuLoadSettings.ShortcutKeys = CType((System.Windows.Forms.Keys.Control Or System.Windows.Forms.Keys.O), System.Windows.Forms.Keys)
+        Me.mnuLoadSettings.ShortcutKeys = System.Windows.Forms.Keys.None
         Me.mnuLoadSettings.ShowShortcutKeys = False
         Me.mnuLoadSettings.Size = New System.Drawing.Size(175, 22)
         Me.mnuLoadSettings.Text = "Load Settings"

@@ -4,7 +4,12 @@ Public Class frmAvmRangeCorrection
     ''' not write into the shared table.
     ''' </summary>
     Dim boolFormLoaded As Boolean = False
+    ''' <summary>
+    ''' Copy of the factors taken when the window loads. Cancel puts them back.
+    ''' </summary>
+    Dim intRangeCorrectionFactorSaved(UBound(intRangeCorrectionFactor)) As Integer
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        intRangeCorrectionFactor.CopyTo(intRangeCorrectionFactorSaved, 0)
         ' A stored factor outside 0 to 100000 makes this assignment throw.
         updnCorrectionFactor.Value = intRangeCorrectionFactor(Me.UpDnAVMNumber.Value)
         boolFormLoaded = True
@@ -28,7 +33,7 @@ Public Class frmAvmRangeCorrection
     End Sub
 
     Private Sub Cancel_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Cancel_Button.Click
-        intRangeCorrectionFactor(Me.UpDnAVMNumber.Value) = updnCorrectionFactor.Value
+        intRangeCorrectionFactorSaved.CopyTo(intRangeCorrectionFactor, 0)
         Me.Close()
     End Sub
 End Class

@@ -162,8 +162,8 @@ Error_Log:
             Exit Sub
         End If
 
-        ' Line breaks are removed only from text that contains the literal characters "vbCr".
-        If InStr(strtext, "vbCr") <> 0 Then
+        ' Line breaks are removed, so the text stays as long as the rich box stores it.
+        If InStr(strtext, vbCr) <> 0 Then
             strtext = strtext.Replace(vbCrLf, "")
         End If
 

@@ -128,9 +128,9 @@ Public Class frmDock
                 Call ftnLostRecoveryTop(tbpBotPose)
             End If
 
-        Loop Until ftnDocked(sngBotBatteryPreDock) = True Or boolStop = True Or ftnIAmLost(tbpBotPose) = True Or boolShutDown = True
+        Loop Until boolDocked = True Or boolStop = True Or ftnIAmLost(tbpBotPose) = True Or boolShutDown = True
 
-        If ftnDocked(sngBotBatteryPreDock) = True And boolStop = False And boolShutDown = False Then
+        If boolDocked = True And boolStop = False And boolShutDown = False Then
             If ftnIAmLost(tbpBotPose) = True Then tbpBotPose = ftnLocalize_Top(tbpBotPose)
             ' After a confirmed dock, the pose location is set to the dock position whatever
             ' localization reported.

@@ -262,7 +262,7 @@ Public Class frmLandMarkEdit
 
     Private Sub UpDnRecognized_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBoxRecognized.TextChanged
         If ftnCheckText(TextBoxRecognized.Text) Then
-            tlmLandMarkArray(CInt(UpDnLM.Value)).LandMarkRecognized = CInt(Int(TextBoxRecognized.Text))
+            tlmLandMarkArray(CInt(UpDnLM.Value)).LandMarkRecognized = CInt(Int(Val(TextBoxRecognized.Text)))
             boolSettingsChanged = True
             boolValidtyRegionFocused = False
             boolLocationFocused = False
@@ -482,7 +482,8 @@ Public Class frmLandMarkEdit
     ''' </summary>
     Private Sub UpDnValid_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBoxValid.TextChanged
         If ftnCheckText(TextBoxValid.Text) Then
-            tlmLandMarkArray(CInt(UpDnLM.Value)).LandMarkValid = CInt(Int(TextBoxValid.Text))
+            tlmLandMarkArray(CInt(UpDnLM.Value)).LandMarkValid = CInt(Int(Val(TextBoxValid.Text)))
+            boolSettingsChanged = True
         End If
         subLM_Refresh()
     End Sub
@@ -544,6 +545,7 @@ Public Class frmLandMarkEdit
         tlmLandMarkArray(127).LandMarkValid = 0
         subLM_Refresh()
         boolValidtyRegionFocused = False
+        boolSettingsChanged = True
     End Sub
 
     Private Sub PicSearchButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles PicSearchButton.Click

@@ -17,7 +17,9 @@ Public Class frmSlam
             bmpSlamMap.Dispose()
             ' The file is scaled to the size of myMap's image, so a file of any size fills the
             ' same pixel grid.
-            bmpSlamMap = New Bitmap(Image.FromFile(OpenFD.FileName), GotABotClass.myMap.Image.Width, GotABotClass.myMap.Image.Height)
+            Using imgFile As Image = Image.FromFile(OpenFD.FileName)
+                bmpSlamMap = New Bitmap(imgFile, GotABotClass.myMap.Image.Width, GotABotClass.myMap.Image.Height)
+            End Using
 
             Call subLoadSlamMapArray()
         End If 'result

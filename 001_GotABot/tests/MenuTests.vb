@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 Imports Xunit
 
 ' Menu items that open a submenu, a map click that starts a drive, the Landmark editor's location
-' box and its glyph image, as a user reaches them under Mono.
+' box and its glyph image, as a user reaches them under Mono, and the Open Map shortcut.
 <Collection("GotABot")>
 Public Class MenuTests
     Public Sub New()
@@ -110,6 +110,17 @@ Public Class MenuTests
     Private Sub subPointAtCell(ByVal frm As GotABotClass, ByVal intX As Integer, ByVal intY As Integer)
         Cursor.Position = frm.myMap.PointToScreen(New Drawing.Point(frm.myMap.Padding.Left + CInt(intX * sngZoom),
                                                                     frm.myMap.Padding.Top + CInt(intY * sngZoom)))
+    End Sub
+
+    ''' <summary>
+    ''' Ctrl+O, shown next to Open Map, belongs to Open Map alone (Load Settings held it too, hidden,
+    ''' and got the key).
+    ''' </summary>
+    <Fact>
+    Public Sub OpenMapShortcutIsOpenMapsAlone()
+        Dim frm As GotABotClass = GotABot.My.MyProject.Forms.GotABotClass
+        Assert.Equal(Keys.Control Or Keys.O, frm.mnuOpen.ShortcutKeys)
+        Assert.NotEqual(Keys.Control Or Keys.O, frm.mnuLoadSettings.ShortcutKeys)
     End Sub
 
     ''' <summary>

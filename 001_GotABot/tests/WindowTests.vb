@@ -1,7 +1,8 @@
 Imports System.Reflection
 Imports Xunit
 
-' The Landmark editor's Delete, Find and Next, and the debug window's log file.
+' The Landmark editor's Delete, Find and Next and count boxes, the AVM range correction window's
+' Cancel, and the debug window's log file.
 <Collection("GotABot")>
 Public Class WindowTests
     Private ReadOnly frmLM As frmLandMarkEdit
@@ -25,9 +26,11 @@ Public Class WindowTests
         tlmLandMarkArray(5).LandMarkName = "Gone"
         tlmLandMarkArray(127).LandMarkName = "Last"
         frmLM.UpDnLM.Value = 5
+        boolSettingsChanged = False
         subClick("butDeleteLM_Click")
         Assert.Equal("Last", tlmLandMarkArray(126).LandMarkName)
         Assert.Equal("", tlmLandMarkArray(127).LandMarkName)
+        Assert.True(boolSettingsChanged)
     End Sub
 
     <Fact>
@@ -50,6 +53,28 @@ Public Class WindowTests
         frmLM.TextBoxRecognized.Text = ""
         frmLM.TextBoxName.Text = "Door"
         Assert.Equal("Door", tlmLandMarkArray(4).LandMarkName)
+    End Sub
+
+    <Fact>
+    Public Sub CountBoxesTakeTheLeadingNumberOfTypedText()
+        frmLM.UpDnLM.Value = 6
+        frmLM.TextBoxRecognized.Text = "12abc"
+        Assert.Equal(12, tlmLandMarkArray(6).LandMarkRecognized)
+        boolSettingsChanged = False
+        frmLM.TextBoxValid.Text = "7x"
+        Assert.Equal(7, tlmLandMarkArray(6).LandMarkValid)
+        Assert.True(boolSettingsChanged)
+    End Sub
+
+    <Fact>
+    Public Sub CancelInTheRangeCorrectionWindowPutsTheFactorBack()
+        intRangeCorrectionFactor(3) = 100
+        Dim frmAvm As frmAvmRangeCorrection = GotABot.My.MyProject.Forms.frmAvmRangeCorrection
+        frmAvm.Show()
+        frmAvm.UpDnAVMNumber.Value = 3
+        frmAvm.updnCorrectionFactor.Value = 250
+        frmAvm.Cancel_Button.PerformClick()
+        Assert.Equal(100, intRangeCorrectionFactor(3))
     End Sub
 
     <Fact>
