@@ -142,8 +142,8 @@ Public Module modUtilities
     Public Sub subWait(ByVal intMillseconds As Integer)
         On Error Resume Next
 
-        ' Being Static, the end time is one variable shared by every call of subWait.
-        Static dtEndTime As DateTime
+        ' Being local, the end time belongs to this call alone.
+        Dim dtEndTime As DateTime
 
         ' The deadline is fixed once per call. Because the loop tests at its end, a zero or
         ' negative wait still pumps events once.
@@ -376,11 +376,11 @@ Public Module modUtilities
         On Error Resume Next
 
         ftnLocationFromPossibleBotPose.X = CShort(tbpEstimatedPose.Location.X _
-            + tmcOffset.X * Cos(ftnDegreeToRadian(tbpBotPose.Orientation)) / sngGridSize _
-            - tmcOffset.Y * Sin(ftnDegreeToRadian(tbpBotPose.Orientation)) / sngGridSize)
+            + tmcOffset.X * Cos(ftnDegreeToRadian(tbpEstimatedPose.Orientation)) / sngGridSize _
+            - tmcOffset.Y * Sin(ftnDegreeToRadian(tbpEstimatedPose.Orientation)) / sngGridSize)
         ftnLocationFromPossibleBotPose.Y = CShort(tbpEstimatedPose.Location.Y _
-            - tmcOffset.Y * Cos(ftnDegreeToRadian(tbpBotPose.Orientation)) / sngGridSize _
-            - tmcOffset.X * Sin(ftnDegreeToRadian(tbpBotPose.Orientation)) / sngGridSize)
+            - tmcOffset.Y * Cos(ftnDegreeToRadian(tbpEstimatedPose.Orientation)) / sngGridSize _
+            - tmcOffset.X * Sin(ftnDegreeToRadian(tbpEstimatedPose.Orientation)) / sngGridSize)
         ftnLocationFromPossibleBotPose = ftnCheckMapArrayLimits(ftnLocationFromPossibleBotPose)
 
     End Function
@@ -391,7 +391,7 @@ Public Module modUtilities
         'This function returns the map point given a bots pose and a range and angle.
 
         Static sngAbsoluteAngle As Single
-        sngAbsoluteAngle = ftnConvertTo180(tbpBotPose.Orientation + trvRangeVector.sngAngle)
+        sngAbsoluteAngle = ftnConvertTo180(tbpEstimatedPose.Orientation + trvRangeVector.sngAngle)
         ftnLocationFromPossibleBotPose.X = CShort(trvRangeVector.sngRange * Cos(ftnDegreeToRadian(sngAbsoluteAngle)) / sngGridSize)
         ftnLocationFromPossibleBotPose.Y = CShort(trvRangeVector.sngRange * -Sin(ftnDegreeToRadian(sngAbsoluteAngle)) / sngGridSize)
         ftnLocationFromPossibleBotPose.X = ftnLocationFromPossibleBotPose.X + tbpEstimatedPose.Location.X
@@ -406,7 +406,7 @@ Public Module modUtilities
         'This function returns the map point given a bots pose given a range and angle.
 
         Static sngAbsoluteAngle As Single
-        sngAbsoluteAngle = ftnConvertTo180(tbpBotPose.Orientation + sngRelativeAngle)
+        sngAbsoluteAngle = ftnConvertTo180(tbpEstimatedPose.Orientation + sngRelativeAngle)
         ftnLocationFromPossibleBotPose.X = CShort(sngDistance * Cos(ftnDegreeToRadian(sngAbsoluteAngle)) / sngGridSize)
         ftnLocationFromPossibleBotPose.Y = CShort(sngDistance * -Sin(ftnDegreeToRadian(sngAbsoluteAngle)) / sngGridSize)
         ftnLocationFromPossibleBotPose.X = ftnLocationFromPossibleBotPose.X + tbpEstimatedPose.Location.X

@@ -38,4 +38,41 @@ Public Class NavigationMendTests
         Assert.False(ftnAnglesWithinUncertainty(CShort(10), CShort(170), CShort(5)))
         Assert.False(ftnAnglesWithinUncertainty(10.0F, 170.0F, 5.0F))
     End Sub
+
+    <Fact>
+    Public Sub PointsFromAPossiblePoseFollowItsOrientation()
+        subUseProgramFolder()
+        Dim tbpSaved As typeBotPose = tbpBotPose
+        Try
+            tbpBotPose = ftnPose(60, 45, 0)
+            Dim tbpPossible As typeBotPose = ftnPose(100, 100, 90)
+            Dim trvAhead As typeRangeVector
+            trvAhead.sngRange = 10
+            ' Ten units ahead of a bot facing 90 degrees is ten cells up the map.
+            Dim tmcExpected As typeMapCoordinate = ftnLocation(100, 90)
+            Assert.Equal(tmcExpected, ftnLocationFromPossibleBotPose(tbpPossible, ftnLocation(10, 0)))
+            Assert.Equal(tmcExpected, ftnLocationFromPossibleBotPose(tbpPossible, trvAhead))
+            Assert.Equal(tmcExpected, ftnLocationFromPossibleBotPose(tbpPossible, 0, 10))
+        Finally
+            tbpBotPose = tbpSaved
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub WaitLastsItsTimeWhenAnotherThreadWaits()
+        subUseProgramFolder()
+        Dim dtStart As DateTime = Now
+        Dim thdOther As New Threading.Thread(Sub() subWait(100))
+        ' The other thread starts its short wait while this one is in its long wait.
+        Dim tmrStart As New System.Windows.Forms.Timer With {.Interval = 100}
+        AddHandler tmrStart.Tick, Sub()
+                                      tmrStart.Stop()
+                                      thdOther.Start()
+                                  End Sub
+        tmrStart.Start()
+        subWait(1000)
+        tmrStart.Dispose()
+        thdOther.Join()
+        Assert.True((Now - dtStart).TotalMilliseconds >= 950, "waited " & (Now - dtStart).TotalMilliseconds)
+    End Sub
 End Class
