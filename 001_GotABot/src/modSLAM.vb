@@ -86,6 +86,7 @@ Module modSLAM
 
             ' Path search thresholds the map again and adds buffer space, so it sees every update
             ' made by the moves above.
+            boolFoundPath = False                                   ' A search that ends in an error finds no path
             boolFoundPath = ftnFindSlamPath()
             If boolFoundPath = True And boolStop = False Then
 
@@ -206,7 +207,7 @@ Module modSLAM
             frmDebug.subWriteLogs(Color.Black, Now & " @@@@@@@@@@@ ")
             frmDebug.subWriteLogs(Color.Black, Now & " @@@@@@@@@@@ ")
 
-        ElseIf boolFoundPath = False Then
+        ElseIf boolFoundPath = False And Not ftnMapLocationsEqual(tmcDestination, tbpBotPose.Location) Then
             ' Couldn't find path to proposed new location, was point occupied?
             ' Mark grey hoping higher occupancy will let us find alternative
             Call subSlamMarkAsMoreOccupied(tmcDestination)
@@ -911,7 +912,7 @@ Module modSLAM
                 ' Pixels above 129 become white and the rest black.
                 imginvert = img_0.ThresholdBinary(New Emgu.CV.Structure.Gray(129), New Emgu.CV.Structure.Gray(255))
 
-                bmpSlamMap = imginvert.ToBitmap()
+                bmpSlamMap = imginvert.Convert(Of Emgu.CV.Structure.Bgr, Byte)().ToBitmap()
 
                 strStatusDriving = "SLAM Smooth Map"
 
@@ -934,7 +935,7 @@ Module modSLAM
                 ' lines on white.
                 imgcanny = img_0.Canny(New Emgu.CV.Structure.Gray(64), New Emgu.CV.Structure.Gray(120))   ' black on white
 
-                bmpSlamMap = imgcanny.Not.ToBitmap()
+                bmpSlamMap = imgcanny.Not.Convert(Of Emgu.CV.Structure.Bgr, Byte)().ToBitmap()
                 strStatusDriving = "SLAM Edge Map "
 
             End If
@@ -1096,6 +1097,7 @@ Module modSLAM
 
         Dim intX As Integer
         Dim intY As Integer
+        Dim tmcLocationTemp As typeMapCoordinate
 
         ftnLocationReachable = False
 
@@ -1111,10 +1113,14 @@ Module modSLAM
                     ' --------------------------
                     ' Bot passes through 1 unit of open space. 
                     ' -------------------------- 
-                    If byteSlamRawMapArray(tmcLocationToCheck.X + intX, tmcLocationToCheck.Y + intY) < 120 Then ftnLocationReachable = True
-                    If byteSlamRawMapArray(tmcLocationToCheck.X - intX, tmcLocationToCheck.Y + intY) < 120 Then ftnLocationReachable = True
-                    If byteSlamRawMapArray(tmcLocationToCheck.X + intX, tmcLocationToCheck.Y - intY) < 120 Then ftnLocationReachable = True
-                    If byteSlamRawMapArray(tmcLocationToCheck.X - intX, tmcLocationToCheck.Y - intY) < 120 Then ftnLocationReachable = True
+                    tmcLocationTemp = ftnCheckMapArrayLimits(ftnConvertToTMC(tmcLocationToCheck.X + intX, tmcLocationToCheck.Y + intY))
+                    If byteSlamRawMapArray(tmcLocationTemp.X, tmcLocationTemp.Y) < 120 Then ftnLocationReachable = True
+                    tmcLocationTemp = ftnCheckMapArrayLimits(ftnConvertToTMC(tmcLocationToCheck.X - intX, tmcLocationToCheck.Y + intY))
+                    If byteSlamRawMapArray(tmcLocationTemp.X, tmcLocationTemp.Y) < 120 Then ftnLocationReachable = True
+                    tmcLocationTemp = ftnCheckMapArrayLimits(ftnConvertToTMC(tmcLocationToCheck.X + intX, tmcLocationToCheck.Y - intY))
+                    If byteSlamRawMapArray(tmcLocationTemp.X, tmcLocationTemp.Y) < 120 Then ftnLocationReachable = True
+                    tmcLocationTemp = ftnCheckMapArrayLimits(ftnConvertToTMC(tmcLocationToCheck.X - intX, tmcLocationToCheck.Y - intY))
+                    If byteSlamRawMapArray(tmcLocationTemp.X, tmcLocationTemp.Y) < 120 Then ftnLocationReachable = True
                 Next intY
             Next intX
 
