@@ -888,87 +888,82 @@ Public Module modSettings
 
         Public Sub New(ByVal _xml_tmcDock As typeMapCoordinate, ByVal _xml_intDockOrientation As Integer, ByVal _xml_intDockTriggerPC As Integer, ByVal _xml_boolDockBackIn As Boolean, ByVal _xml_sngDockTriggerBot As Single, ByVal _xml_sngKinectCalibrate As Single, ByVal _xml_sngKinectCurveAdjust As Single, ByVal _xml_ipKinectAddress As String, ByVal _xml_Robot_IPAddress As String, ByVal _xml_tmcScanVectorOffset As typeMapCoordinate, ByVal _xml_intNumberOfScanVectors As Integer, ByVal _xml_Robot_Port As Integer, ByVal _xml_sngLocalizationTime As Single, ByVal _xml_sngVelocityCorrectionFactor As Single, ByVal _xml_sngAngularVelocityCorrectionFactor As Single, ByVal _xml_sngBotLinearAcceleration As Single, ByVal _xml_sngBotLinearVelocity As Single, ByVal _xml_sngBotAngularVelocity As Single, ByVal _xml_sngBotAngularAcceleration As Single, ByVal _xml_sngUnusedSavedVariable As Single, ByVal _xml_strNewsURL As String, ByVal _xml_strWeatherURL As String, ByVal _xml_strPassword As String, ByVal _xml_sngBotDiameter As Single, ByVal _xml_sngCameraFOV As Single, ByVal _xml_ticCameraResolution As typeImageCoordinate, ByVal _xml_sngBotMovementAccuracy As Single, ByVal _xml_sngCameraOffset As Single, ByVal _xml_sngMaxTravel As Single, ByVal _xml_sngGridSize As Single, ByVal _xml_sngZoom As Single, ByVal _xml_sngVideoDelay As Single, ByVal _xml_strUnits As String, ByVal _xml_tbpBotPose As typeBotPose, ByVal _xml_intRangeCorrectionFactor() As Integer, ByVal _xml_LandMark() As typeLandMark, ByVal _xml_RangeLandMark() As typeLandMark, ByVal _xml_boolPCVoice As Boolean, ByVal _xml_boolShowMore As Boolean, ByVal _xml_boolVerboseLogFile As Boolean, ByVal _xml_boolEnableYRotation As Boolean, ByVal _xml_boolSimulatedMovement As Boolean, ByVal _xml_mnuEnableLocalRCC As Boolean, ByVal _xml_mnuEnableGotAGlyph As Boolean, ByVal _xml_mnuAVM As Boolean, ByVal _xml_mnuEnableLocalRR As Boolean, ByVal _xml_mnuEnableBotRCC As Boolean, ByVal _xml_boolViewLM As Boolean, ByVal _xml_boolViewDebug As Boolean, ByVal _xml_boolEnableLocalizationWhileMoving As Boolean, ByVal _xml_boolMute As Boolean, ByVal _xml_boolER1Selected As Boolean, ByVal _xml_boolEnableBumperSwitches_ER1 As Boolean, ByVal _xml_boolEnableEvolutionIR_ER1 As Boolean, ByVal _xml_intEvolution_IR_Threshold As Integer, ByVal _xml_boolEnableRangerAveraging As Boolean, ByVal _xml_boolRoboRealmBotSelected As Boolean, ByVal _xml_boolAllowRoboRealmToControlBot As Boolean)
             On Error Resume Next
-            tmcDock = xml_tmcDock
-            intDockOrientation = xml_intDockOrientation
-            intDockTriggerPC = xml_intDockTriggerPC
-            boolDockBackIn = xml_boolDockBackIn
-            sngDockTriggerBot = xml_sngDockTriggerBot
-            sngKinectCalibrate = xml_sngKinectCalibrate
-            sngKinectCurveAdjust = xml_sngKinectCurveAdjust
-            ipKinectAddress = Net.IPAddress.Parse(xml_ipKinectAddress.Trim)
-            tmcScanVectorOffset = xml_tmcScanVectorOffset
-            intNumberOfScanVectors = xml_intNumberOfScanVectors
-            ipRobot_IPAddress = Net.IPAddress.Parse(xml_Robot_IPAddress.Trim)
-            intRobot_Port = xml_Robot_Port
-            sngBotLinearAcceleration = xml_sngBotLinearAcceleration
-            sngBotLinearVelocity = xml_sngBotLinearVelocity
-            sngBotAngularVelocity = xml_sngBotAngularVelocity
-            sngBotAngularAcceleration = xml_sngBotAngularAcceleration
-            sngUnusedSavedVariable = xml_sngUnusedSavedVariable
-            sngLocalizationTime = xml_sngLocalizationTime
-            sngVelocityCorrectionFactor = xml_sngVelocityCorrectionFactor
-            sngAngularVelocityCorrectionFactor = xml_sngAngularVelocityCorrectionFactor
-            If xml_strNewsURL <> "" Then
-                strNewsURL = xml_strNewsURL
+            xml_tmcDock = _xml_tmcDock
+            xml_intDockOrientation = _xml_intDockOrientation
+            xml_intDockTriggerPC = _xml_intDockTriggerPC
+            xml_boolDockBackIn = _xml_boolDockBackIn
+            xml_sngDockTriggerBot = _xml_sngDockTriggerBot
+            xml_sngKinectCalibrate = _xml_sngKinectCalibrate
+            xml_sngKinectCurveAdjust = _xml_sngKinectCurveAdjust
+            xml_ipKinectAddress = _xml_ipKinectAddress
+            xml_tmcScanVectorOffset = _xml_tmcScanVectorOffset
+            xml_intNumberOfScanVectors = _xml_intNumberOfScanVectors
+            xml_Robot_IPAddress = _xml_Robot_IPAddress
+            xml_Robot_Port = _xml_Robot_Port
+            xml_sngBotLinearAcceleration = _xml_sngBotLinearAcceleration
+            xml_sngBotLinearVelocity = _xml_sngBotLinearVelocity
+            xml_sngBotAngularVelocity = _xml_sngBotAngularVelocity
+            xml_sngBotAngularAcceleration = _xml_sngBotAngularAcceleration
+            xml_sngUnusedSavedVariable = _xml_sngUnusedSavedVariable
+            xml_sngLocalizationTime = _xml_sngLocalizationTime
+            xml_sngVelocityCorrectionFactor = _xml_sngVelocityCorrectionFactor
+            xml_sngAngularVelocityCorrectionFactor = _xml_sngAngularVelocityCorrectionFactor
+            If _xml_strNewsURL <> "" Then
+                xml_strNewsURL = _xml_strNewsURL
             End If
-            If xml_strWeatherURL <> "" Then
-                strWeatherURL = xml_strWeatherURL
+            If _xml_strWeatherURL <> "" Then
+                xml_strWeatherURL = _xml_strWeatherURL
             End If
-            strPassword = xml_strPassword
-            sngBotDiameter = xml_sngBotDiameter
-            sngCameraFOV = xml_sngCameraFOV
-            ticCameraResolution = xml_ticCameraResolution
-            sngBotMovementAccuracy = xml_sngBotMovementAccuracy
-            sngCameraOffset = xml_sngCameraOffset
-            sngMaxTravel = xml_sngMaxTravel
-            sngZoom = xml_sngZoom
-            sngStartOfMoveDelay = xml_sngVideoDelay
-            sngGridSize = xml_sngGridSize
-            GotABotClass.mnuMapUnits.Text = xml_strUnits
-            With tbpBotPose
-                .Location = xml_tbpBotPose.Location
-                .LocationUncertainty = xml_tbpBotPose.LocationUncertainty
-                .Orientation = xml_tbpBotPose.Orientation
-                .OrientationUncertainty = xml_tbpBotPose.OrientationUncertainty
+            xml_strPassword = _xml_strPassword
+            xml_sngBotDiameter = _xml_sngBotDiameter
+            xml_sngCameraFOV = _xml_sngCameraFOV
+            xml_ticCameraResolution = _xml_ticCameraResolution
+            xml_sngBotMovementAccuracy = _xml_sngBotMovementAccuracy
+            xml_sngCameraOffset = _xml_sngCameraOffset
+            xml_sngMaxTravel = _xml_sngMaxTravel
+            xml_sngZoom = _xml_sngZoom
+            xml_sngVideoDelay = _xml_sngVideoDelay
+            xml_sngGridSize = _xml_sngGridSize
+            xml_strUnits = _xml_strUnits
+            With Me._xml_tbpBotPose
+                .Location = _xml_tbpBotPose.Location
+                .LocationUncertainty = _xml_tbpBotPose.LocationUncertainty
+                .Orientation = _xml_tbpBotPose.Orientation
+                .OrientationUncertainty = _xml_tbpBotPose.OrientationUncertainty
             End With
             For intCount = 1 To 14
-                trfRangeFinders(intCount) = CType(xml_trfRangeFinders(intCount), typeRangeFinder)
+                xml_trfRangeFinders(intCount) = trfRangeFinders(intCount)
             Next
-            For intCount = 0 To UBound(intRangeCorrectionFactor)
-                intRangeCorrectionFactor(intCount) = xml_intRangeCorrectionFactor(intCount)
+            For intCount = 0 To UBound(_xml_intRangeCorrectionFactor)
+                xml_intRangeCorrectionFactor(intCount) = _xml_intRangeCorrectionFactor(intCount)
             Next
-            For intCount = 0 To UBound(tlmLandMarkArray)
-                tlmLandMarkArray(intCount) = CType(xml_LandMark(intCount), typeLandMark)
+            For intCount = 0 To UBound(_xml_LandMark)
+                xml_LandMark(intCount) = _xml_LandMark(intCount)
             Next
-            For intCount = 0 To UBound(tlm2DScanLandMarkArray)
-                tlm2DScanLandMarkArray(intCount) = CType(xml_RangeLandMark(intCount), typeLandMark)
+            For intCount = 0 To UBound(_xml_RangeLandMark)
+                xml_RangeLandMark(intCount) = _xml_RangeLandMark(intCount)
             Next
-            boolPCVoice = xml_boolPCVoice
-            boolShowMore = xml_boolShowMore
-            boolVerboseLogFile = xml_boolVerboseLogFile
-            boolEnableYRotation = xml_boolEnableYRotation
-            boolSimulatedMovement = xml_boolSimulatedMovement
-            GotABotClass.mnuEnableLocalRCC.Checked = xml_mnuEnableLocalRCC
-            boolEnableLocalRCC = xml_mnuEnableLocalRCC
-            GotABotClass.mnuEnableGotAGlyph.Checked = xml_mnuEnableGotAGlyph
-            boolEnableGotAGlyph = xml_mnuEnableGotAGlyph
-            boolEnableAVM = xml_mnuEnableAVM
-            GotABotClass.mnuEnableLocalRR.Checked = xml_mnuEnableLocalRR
-            boolEnableLocalRR = xml_mnuEnableLocalRR
-            GotABotClass.mnuEnableBotRCC.Checked = xml_mnuEnableBotRCC
-            boolEnableBotRCC = xml_mnuEnableBotRCC
-            boolViewLM = xml_boolViewLM
-            boolViewDebug = xml_boolViewDebug
-            boolEnableLocalizationWhileMoving = xml_boolEnableLocalizationWhileMoving
-            boolMute = xml_boolMute
-            GotABotClass.mnuMute.Checked = boolMute
-            boolER1Selected = xml_boolER1Selected
-            boolEnableBumperSwitches_ER1 = xml_boolEnableBumperSwitches_ER1
-            boolEnableEvolutionIR_ER1 = xml_boolEnableEvolutionIR_ER1
-            intEvolution_IR_Threshold = xml_intEvolution_IR_Threshold
-            boolEnableRangerAveraging = xml_boolEnableRangerAveraging
-            boolRoboRealmBotSelected = xml_boolRoboRealmBotSelected
-            boolAllowRoboRealmToControlBot = xml_boolAllowRoboRealmToControlBot
+            xml_boolPCVoice = _xml_boolPCVoice
+            xml_boolShowMore = _xml_boolShowMore
+            xml_boolVerboseLogFile = _xml_boolVerboseLogFile
+            xml_boolEnableYRotation = _xml_boolEnableYRotation
+            xml_boolSimulatedMovement = _xml_boolSimulatedMovement
+            xml_mnuEnableLocalRCC = _xml_mnuEnableLocalRCC
+            xml_mnuEnableGotAGlyph = _xml_mnuEnableGotAGlyph
+            xml_mnuEnableAVM = _xml_mnuAVM
+            xml_mnuEnableLocalRR = _xml_mnuEnableLocalRR
+            xml_mnuEnableBotRCC = _xml_mnuEnableBotRCC
+            xml_boolViewLM = _xml_boolViewLM
+            xml_boolViewDebug = _xml_boolViewDebug
+            xml_boolEnableLocalizationWhileMoving = _xml_boolEnableLocalizationWhileMoving
+            xml_boolMute = _xml_boolMute
+            xml_boolER1Selected = _xml_boolER1Selected
+            xml_boolEnableBumperSwitches_ER1 = _xml_boolEnableBumperSwitches_ER1
+            xml_boolEnableEvolutionIR_ER1 = _xml_boolEnableEvolutionIR_ER1
+            xml_intEvolution_IR_Threshold = _xml_intEvolution_IR_Threshold
+            xml_boolEnableRangerAveraging = _xml_boolEnableRangerAveraging
+            xml_boolRoboRealmBotSelected = _xml_boolRoboRealmBotSelected
+            xml_boolAllowRoboRealmToControlBot = _xml_boolAllowRoboRealmToControlBot
         End Sub
 
         Public Sub SaveSettingsXml(ByVal path As String)
