@@ -52,20 +52,21 @@ Module modMapDraw
             intPixelX = CInt(Int(tbpBotPose.Location.X * sngZoom))
             intPixelY = CInt(Int(tbpBotPose.Location.Y * sngZoom))
 
+            Dim grfMap As Graphics = GotABotClass.myMap.CreateGraphics
             'Draw bot
-            GotABotClass.myMap.CreateGraphics.DrawArc(Pens.Green, intPixelX - intBotRadius, intPixelY - intBotRadius, sngBotDiameter / sngGridSize * sngZoom, sngBotDiameter / sngGridSize * sngZoom, 0, 360)
-            GotABotClass.myMap.CreateGraphics.FillEllipse(Brushes.Green, intPixelX - intBotRadius, intPixelY - intBotRadius, sngBotDiameter / sngGridSize * sngZoom, sngBotDiameter / sngGridSize * sngZoom)
+            grfMap.DrawArc(Pens.Green, intPixelX - intBotRadius, intPixelY - intBotRadius, sngBotDiameter / sngGridSize * sngZoom, sngBotDiameter / sngGridSize * sngZoom, 0, 360)
+            grfMap.FillEllipse(Brushes.Green, intPixelX - intBotRadius, intPixelY - intBotRadius, sngBotDiameter / sngGridSize * sngZoom, sngBotDiameter / sngGridSize * sngZoom)
 
             ' Y is subtracted because screen Y grows downward. With orientation 90 and radius 6,
             ' the line ends at (x, y-6), straight up.
-            GotABotClass.myMap.CreateGraphics.DrawLine(Pens.Yellow, intPixelX, intPixelY, CInt(intPixelX + intBotRadius * Math.Cos(ftnDegreeToRadian(tbpBotPose.Orientation))), CInt(intPixelY - intBotRadius * Math.Sin(ftnDegreeToRadian(tbpBotPose.Orientation))))
+            grfMap.DrawLine(Pens.Yellow, intPixelX, intPixelY, CInt(intPixelX + intBotRadius * Math.Cos(ftnDegreeToRadian(tbpBotPose.Orientation))), CInt(intPixelY - intBotRadius * Math.Sin(ftnDegreeToRadian(tbpBotPose.Orientation))))
 
             ' The outline reads tbpBotPose from outside this routine, not the clamped copy made
             ' above, and is drawn after the body so it sits on top.
             Call subDrawBotUncertaintyOutline()
 
-            GotABotClass.myMap.CreateGraphics.Flush()
-            GotABotClass.myMap.CreateGraphics.Dispose()
+            grfMap.Flush()
+            grfMap.Dispose()
         End If
 
 
@@ -105,12 +106,13 @@ Module modMapDraw
             If tmcOldBotLocation.X = 0 And tmcOldBotLocation.Y = 0 Then
                 'Bot not initialized yet
             Else
+                Dim grfMap As Graphics = GotABotClass.myMap.CreateGraphics
                 'Erase Bot
-                GotABotClass.myMap.CreateGraphics.DrawArc(Pens.White, intPixelX - intBotRadius, intPixelY - intBotRadius, sngBotDiameter / sngGridSize * sngZoom, sngBotDiameter / sngGridSize * sngZoom, 0, 360)
-                GotABotClass.myMap.CreateGraphics.FillEllipse(Brushes.White, intPixelX - intBotRadius, intPixelY - intBotRadius, sngBotDiameter / sngGridSize * sngZoom, sngBotDiameter / sngGridSize * sngZoom)
+                grfMap.DrawArc(Pens.White, intPixelX - intBotRadius, intPixelY - intBotRadius, sngBotDiameter / sngGridSize * sngZoom, sngBotDiameter / sngGridSize * sngZoom, 0, 360)
+                grfMap.FillEllipse(Brushes.White, intPixelX - intBotRadius, intPixelY - intBotRadius, sngBotDiameter / sngGridSize * sngZoom, sngBotDiameter / sngGridSize * sngZoom)
 
-                GotABotClass.myMap.CreateGraphics.Flush()
-                GotABotClass.myMap.CreateGraphics.Dispose()
+                grfMap.Flush()
+                grfMap.Dispose()
             End If
         End If
 
@@ -160,24 +162,25 @@ Module modMapDraw
         sngY2 = shtY
         sngX2 = shtX
 
+        Dim grfMap As Graphics = GotABotClass.myMap.CreateGraphics
         'DrawBotOutline
-        GotABotClass.myMap.CreateGraphics.DrawRectangle(Pens.YellowGreen, _
+        grfMap.DrawRectangle(Pens.YellowGreen, _
             (sngX1) * sngZoom, (sngY1) * sngZoom, (sngX2 - sngX1) * sngZoom, (sngY2 - sngY1) * sngZoom)
 
         'Draw left orientation arrow of region of uncertainty
-        GotABotClass.myMap.CreateGraphics.DrawLine(Pens.YellowGreen, _
+        grfMap.DrawLine(Pens.YellowGreen, _
                                               tbpBotPose.Location.X * sngZoom, tbpBotPose.Location.Y * sngZoom, _
                                               CInt(tbpBotPose.Location.X * sngZoom + sngBotDiameter / sngGridSize * sngZoom / 2 * Math.Cos(ftnDegreeToRadian(CShort(tbpBotPose.Orientation + tbpBotPose.OrientationUncertainty)))), _
                                               CInt(tbpBotPose.Location.Y * sngZoom - sngBotDiameter / sngGridSize * sngZoom / 2 * Math.Sin(ftnDegreeToRadian(CShort((tbpBotPose.Orientation + tbpBotPose.OrientationUncertainty))))))
 
         'Draw right orientation arrow of region of uncertainty
-        GotABotClass.myMap.CreateGraphics.DrawLine(Pens.YellowGreen, _
+        grfMap.DrawLine(Pens.YellowGreen, _
                                               tbpBotPose.Location.X * sngZoom, tbpBotPose.Location.Y * sngZoom, _
                                               CInt(tbpBotPose.Location.X * sngZoom + sngBotDiameter / sngGridSize * sngZoom / 2 * Math.Cos(ftnDegreeToRadian(CShort(tbpBotPose.Orientation - tbpBotPose.OrientationUncertainty)))), _
                                               CInt(tbpBotPose.Location.Y * sngZoom - sngBotDiameter / sngGridSize * sngZoom / 2 * Math.Sin(ftnDegreeToRadian(CShort((tbpBotPose.Orientation - tbpBotPose.OrientationUncertainty))))))
 
-        GotABotClass.myMap.CreateGraphics.Flush()
-        GotABotClass.myMap.CreateGraphics.Dispose()
+        grfMap.Flush()
+        grfMap.Dispose()
 
     End Sub
 
@@ -208,14 +211,15 @@ Module modMapDraw
         p.Width = 8.0F
         p.LineJoin = Drawing2D.LineJoin.Bevel
 
-        GotABotClass.myMap.CreateGraphics.DrawLine(p, (tmcDestination.X * sngZoom - intBotRadius), (tmcDestination.Y * sngZoom - intBotRadius), (tmcDestination.X * sngZoom + intBotRadius), (tmcDestination.Y * sngZoom + intBotRadius))
-        GotABotClass.myMap.CreateGraphics.DrawLine(p, (tmcDestination.X * sngZoom - intBotRadius), (tmcDestination.Y * sngZoom + intBotRadius), (tmcDestination.X * sngZoom + intBotRadius), (tmcDestination.Y * sngZoom - intBotRadius))
+        Dim grfMap As Graphics = GotABotClass.myMap.CreateGraphics
+        grfMap.DrawLine(p, (tmcDestination.X * sngZoom - intBotRadius), (tmcDestination.Y * sngZoom - intBotRadius), (tmcDestination.X * sngZoom + intBotRadius), (tmcDestination.Y * sngZoom + intBotRadius))
+        grfMap.DrawLine(p, (tmcDestination.X * sngZoom - intBotRadius), (tmcDestination.Y * sngZoom + intBotRadius), (tmcDestination.X * sngZoom + intBotRadius), (tmcDestination.Y * sngZoom - intBotRadius))
 
         'Cleanup
         p.Dispose()
 
-        GotABotClass.myMap.CreateGraphics.Flush()
-        GotABotClass.myMap.CreateGraphics.Dispose()
+        grfMap.Flush()
+        grfMap.Dispose()
 
         ' DoEvents makes the marker show at once, but it also lets other queued UI events run
         ' before this routine returns.
@@ -239,19 +243,20 @@ Module modMapDraw
 
         typCoordinate = ftnLocationFromBot(sngRelativeAngle, sngRange)
 
+        Dim grfMap As Graphics = GotABotClass.myMap.CreateGraphics
         If boolGreen Then
-            GotABotClass.myMap.CreateGraphics.DrawLine(Pens.Lime, tbpBotPose.Location.X * sngZoom, tbpBotPose.Location.Y * sngZoom, (typCoordinate.X) * sngZoom, (typCoordinate.Y) * sngZoom)
+            grfMap.DrawLine(Pens.Lime, tbpBotPose.Location.X * sngZoom, tbpBotPose.Location.Y * sngZoom, (typCoordinate.X) * sngZoom, (typCoordinate.Y) * sngZoom)
             Call subDrawSmallLimeCircle(typCoordinate)
         Else
-            GotABotClass.myMap.CreateGraphics.DrawLine(Pens.Red, tbpBotPose.Location.X * sngZoom, tbpBotPose.Location.Y * sngZoom, (typCoordinate.X) * sngZoom, (typCoordinate.Y) * sngZoom)
+            grfMap.DrawLine(Pens.Red, tbpBotPose.Location.X * sngZoom, tbpBotPose.Location.Y * sngZoom, (typCoordinate.X) * sngZoom, (typCoordinate.Y) * sngZoom)
             ' This runs on the UI thread, because other threads exit above, so the red dot is
             ' drawn directly rather than marshalled.
             Call subDrawSmallRedCircle(typCoordinate)
         End If
 
 
-        GotABotClass.myMap.CreateGraphics.Flush()
-        GotABotClass.myMap.CreateGraphics.Dispose()
+        grfMap.Flush()
+        grfMap.Dispose()
 
     End Sub
 
@@ -271,17 +276,18 @@ Module modMapDraw
 
         typCoordinate = ftnLocationFromLocation(tmcStartLocation, trvVector.sngAngle, trvVector.sngRange)
 
+        Dim grfMap As Graphics = GotABotClass.myMap.CreateGraphics
         If boolGreen Then
-            GotABotClass.myMap.CreateGraphics.DrawLine(Pens.Lime, tmcStartLocation.X * sngZoom, tmcStartLocation.Y * sngZoom, (typCoordinate.X) * sngZoom, (typCoordinate.Y) * sngZoom)
+            grfMap.DrawLine(Pens.Lime, tmcStartLocation.X * sngZoom, tmcStartLocation.Y * sngZoom, (typCoordinate.X) * sngZoom, (typCoordinate.Y) * sngZoom)
             Call subDrawSmallLimeCircle(typCoordinate)
         Else
-            GotABotClass.myMap.CreateGraphics.DrawLine(Pens.Red, tmcStartLocation.X * sngZoom, tmcStartLocation.Y * sngZoom, (typCoordinate.X) * sngZoom, (typCoordinate.Y) * sngZoom)
+            grfMap.DrawLine(Pens.Red, tmcStartLocation.X * sngZoom, tmcStartLocation.Y * sngZoom, (typCoordinate.X) * sngZoom, (typCoordinate.Y) * sngZoom)
             Call subDrawSmallRedCircle(typCoordinate)
         End If
 
 
-        GotABotClass.myMap.CreateGraphics.Flush()
-        GotABotClass.myMap.CreateGraphics.Dispose()
+        grfMap.Flush()
+        grfMap.Dispose()
 
     End Sub
 
@@ -301,17 +307,18 @@ Module modMapDraw
 
         typCoordinate = ftnLocationFromLocation(tmcStartLocation, sngOrientation, sngRange)
 
+        Dim grfMap As Graphics = GotABotClass.myMap.CreateGraphics
         If boolGreen Then
-            GotABotClass.myMap.CreateGraphics.DrawLine(Pens.Lime, tmcStartLocation.X * sngZoom, tmcStartLocation.Y * sngZoom, (typCoordinate.X) * sngZoom, (typCoordinate.Y) * sngZoom)
+            grfMap.DrawLine(Pens.Lime, tmcStartLocation.X * sngZoom, tmcStartLocation.Y * sngZoom, (typCoordinate.X) * sngZoom, (typCoordinate.Y) * sngZoom)
             Call subDrawSmallLimeCircle(typCoordinate)
         Else
-            GotABotClass.myMap.CreateGraphics.DrawLine(Pens.Red, tmcStartLocation.X * sngZoom, tmcStartLocation.Y * sngZoom, (typCoordinate.X) * sngZoom, (typCoordinate.Y) * sngZoom)
+            grfMap.DrawLine(Pens.Red, tmcStartLocation.X * sngZoom, tmcStartLocation.Y * sngZoom, (typCoordinate.X) * sngZoom, (typCoordinate.Y) * sngZoom)
             Call subDrawSmallRedCircle(typCoordinate)
         End If
 
 
-        GotABotClass.myMap.CreateGraphics.Flush()
-        GotABotClass.myMap.CreateGraphics.Dispose()
+        grfMap.Flush()
+        grfMap.Dispose()
 
     End Sub
 
@@ -331,18 +338,19 @@ Module modMapDraw
         'Update Pose within boundaries
         tmcLM = ftnCheckMapArrayLimits(tmcLM)
 
+        Dim grfMap As Graphics = GotABotClass.myMap.CreateGraphics
         ' Color equality also compares whether the value is a named colour, so a colour built with
         ' FromArgb with the same ARGB as Color.Green does not match and falls through to red.
         If colColor = Color.Green Then
-            GotABotClass.myMap.CreateGraphics.DrawLine(Pens.Green, tbpBotPose.Location.X * sngZoom, tbpBotPose.Location.Y * sngZoom, (tmcLM.X) * sngZoom, (tmcLM.Y) * sngZoom)
+            grfMap.DrawLine(Pens.Green, tbpBotPose.Location.X * sngZoom, tbpBotPose.Location.Y * sngZoom, (tmcLM.X) * sngZoom, (tmcLM.Y) * sngZoom)
         ElseIf colColor = Color.Yellow Then
-            GotABotClass.myMap.CreateGraphics.DrawLine(Pens.Yellow, tbpBotPose.Location.X * sngZoom, tbpBotPose.Location.Y * sngZoom, (tmcLM.X) * sngZoom, (tmcLM.Y) * sngZoom)
+            grfMap.DrawLine(Pens.Yellow, tbpBotPose.Location.X * sngZoom, tbpBotPose.Location.Y * sngZoom, (tmcLM.X) * sngZoom, (tmcLM.Y) * sngZoom)
         ElseIf colColor = Color.Gray Then
-            GotABotClass.myMap.CreateGraphics.DrawLine(Pens.Gray, tbpBotPose.Location.X * sngZoom, tbpBotPose.Location.Y * sngZoom, (tmcLM.X) * sngZoom, (tmcLM.Y) * sngZoom)
+            grfMap.DrawLine(Pens.Gray, tbpBotPose.Location.X * sngZoom, tbpBotPose.Location.Y * sngZoom, (tmcLM.X) * sngZoom, (tmcLM.Y) * sngZoom)
         ElseIf colColor = Color.Blue Then
-            GotABotClass.myMap.CreateGraphics.DrawLine(Pens.Blue, tbpBotPose.Location.X * sngZoom, tbpBotPose.Location.Y * sngZoom, (tmcLM.X) * sngZoom, (tmcLM.Y) * sngZoom)
+            grfMap.DrawLine(Pens.Blue, tbpBotPose.Location.X * sngZoom, tbpBotPose.Location.Y * sngZoom, (tmcLM.X) * sngZoom, (tmcLM.Y) * sngZoom)
         Else
-            GotABotClass.myMap.CreateGraphics.DrawLine(Pens.Red, tbpBotPose.Location.X * sngZoom, tbpBotPose.Location.Y * sngZoom, (tmcLM.X) * sngZoom, (tmcLM.Y) * sngZoom)
+            grfMap.DrawLine(Pens.Red, tbpBotPose.Location.X * sngZoom, tbpBotPose.Location.Y * sngZoom, (tmcLM.X) * sngZoom, (tmcLM.Y) * sngZoom)
         End If
 
         If frmLandMarkEdit.Visible Then
@@ -351,8 +359,8 @@ Module modMapDraw
             frmLandMarkEdit.Refresh()
         End If
 
-        GotABotClass.myMap.CreateGraphics.Flush()
-        GotABotClass.myMap.CreateGraphics.Dispose()
+        grfMap.Flush()
+        grfMap.Dispose()
 
     End Sub
 
@@ -400,14 +408,15 @@ Module modMapDraw
 
         'Draw center of Landmark
         sngLMRadius = 4 * sngZoom
-        GotABotClass.myMap.CreateGraphics.DrawArc(Pens.CornflowerBlue, sngLMX * sngZoom - sngLMRadius / 2, sngLMY * sngZoom - sngLMRadius / 2, sngLMRadius, sngLMRadius, 0, 360)
-        GotABotClass.myMap.CreateGraphics.FillEllipse(Brushes.CornflowerBlue, sngLMX * sngZoom - sngLMRadius / 2, sngLMY * sngZoom - sngLMRadius / 2, sngLMRadius, sngLMRadius)
+        Dim grfMap As Graphics = GotABotClass.myMap.CreateGraphics
+        grfMap.DrawArc(Pens.CornflowerBlue, sngLMX * sngZoom - sngLMRadius / 2, sngLMY * sngZoom - sngLMRadius / 2, sngLMRadius, sngLMRadius, 0, 360)
+        grfMap.FillEllipse(Brushes.CornflowerBlue, sngLMX * sngZoom - sngLMRadius / 2, sngLMY * sngZoom - sngLMRadius / 2, sngLMRadius, sngLMRadius)
 
         'Draw Bounding Rectangle
-        GotABotClass.myMap.CreateGraphics.DrawRectangle(Pens.CornflowerBlue, (sngLMValidAreaX) * sngZoom, (sngLMValidAreaY) * sngZoom, (sngLMValidAreaWidth) * sngZoom, (sngLMValidAreaHeight) * sngZoom)
+        grfMap.DrawRectangle(Pens.CornflowerBlue, (sngLMValidAreaX) * sngZoom, (sngLMValidAreaY) * sngZoom, (sngLMValidAreaWidth) * sngZoom, (sngLMValidAreaHeight) * sngZoom)
 
-        GotABotClass.myMap.CreateGraphics.Flush()
-        GotABotClass.myMap.CreateGraphics.Dispose()
+        grfMap.Flush()
+        grfMap.Dispose()
 
     End Sub
 
@@ -422,28 +431,29 @@ Module modMapDraw
 
         If GotABotClass.InvokeRequired = True Then Exit Sub
 
+        Dim grfMap As Graphics = GotABotClass.myMap.CreateGraphics
         If colPixel = Color.Red Then
-            GotABotClass.myMap.CreateGraphics.DrawArc(Pens.Red, intPixelX * sngZoom - sngZoom, intPixelY * sngZoom - sngZoom, sngZoom, sngZoom, 0, 360)
-            GotABotClass.myMap.CreateGraphics.FillEllipse(Brushes.Red, intPixelX * sngZoom - sngZoom, intPixelY * sngZoom - sngZoom, sngZoom, sngZoom)
+            grfMap.DrawArc(Pens.Red, intPixelX * sngZoom - sngZoom, intPixelY * sngZoom - sngZoom, sngZoom, sngZoom, 0, 360)
+            grfMap.FillEllipse(Brushes.Red, intPixelX * sngZoom - sngZoom, intPixelY * sngZoom - sngZoom, sngZoom, sngZoom)
         ElseIf colPixel = Color.Yellow Then
-            GotABotClass.myMap.CreateGraphics.DrawArc(Pens.Yellow, intPixelX * sngZoom - sngZoom, intPixelY * sngZoom - sngZoom, sngZoom, sngZoom, 0, 360)
-            GotABotClass.myMap.CreateGraphics.FillEllipse(Brushes.Yellow, intPixelX * sngZoom - sngZoom, intPixelY * sngZoom - sngZoom, sngZoom, sngZoom)
+            grfMap.DrawArc(Pens.Yellow, intPixelX * sngZoom - sngZoom, intPixelY * sngZoom - sngZoom, sngZoom, sngZoom, 0, 360)
+            grfMap.FillEllipse(Brushes.Yellow, intPixelX * sngZoom - sngZoom, intPixelY * sngZoom - sngZoom, sngZoom, sngZoom)
         ElseIf colPixel = Color.Black Then
-            GotABotClass.myMap.CreateGraphics.DrawArc(Pens.Black, intPixelX * sngZoom - sngZoom, intPixelY * sngZoom - sngZoom, sngZoom, sngZoom, 0, 360)
-            GotABotClass.myMap.CreateGraphics.FillEllipse(Brushes.Black, intPixelX * sngZoom - sngZoom, intPixelY * sngZoom - sngZoom, sngZoom, sngZoom)
+            grfMap.DrawArc(Pens.Black, intPixelX * sngZoom - sngZoom, intPixelY * sngZoom - sngZoom, sngZoom, sngZoom, 0, 360)
+            grfMap.FillEllipse(Brushes.Black, intPixelX * sngZoom - sngZoom, intPixelY * sngZoom - sngZoom, sngZoom, sngZoom)
         ElseIf colPixel = Color.White Then
-            GotABotClass.myMap.CreateGraphics.DrawArc(Pens.White, intPixelX * sngZoom - sngZoom, intPixelY * sngZoom - sngZoom, sngZoom, sngZoom, 0, 360)
-            GotABotClass.myMap.CreateGraphics.FillEllipse(Brushes.White, intPixelX * sngZoom - sngZoom, intPixelY * sngZoom - sngZoom, sngZoom, sngZoom)
+            grfMap.DrawArc(Pens.White, intPixelX * sngZoom - sngZoom, intPixelY * sngZoom - sngZoom, sngZoom, sngZoom, 0, 360)
+            grfMap.FillEllipse(Brushes.White, intPixelX * sngZoom - sngZoom, intPixelY * sngZoom - sngZoom, sngZoom, sngZoom)
         ElseIf colPixel = Color.CornflowerBlue Then
-            GotABotClass.myMap.CreateGraphics.DrawArc(Pens.CornflowerBlue, intPixelX * sngZoom - sngZoom, intPixelY * sngZoom - sngZoom, sngZoom, sngZoom, 0, 360)
-            GotABotClass.myMap.CreateGraphics.FillEllipse(Brushes.CornflowerBlue, intPixelX * sngZoom - sngZoom, intPixelY * sngZoom - sngZoom, sngZoom, sngZoom)
+            grfMap.DrawArc(Pens.CornflowerBlue, intPixelX * sngZoom - sngZoom, intPixelY * sngZoom - sngZoom, sngZoom, sngZoom, 0, 360)
+            grfMap.FillEllipse(Brushes.CornflowerBlue, intPixelX * sngZoom - sngZoom, intPixelY * sngZoom - sngZoom, sngZoom, sngZoom)
         Else
-            GotABotClass.myMap.CreateGraphics.DrawArc(Pens.Green, intPixelX * sngZoom - sngZoom, intPixelY * sngZoom - sngZoom, sngZoom, sngZoom, 0, 360)
-            GotABotClass.myMap.CreateGraphics.FillEllipse(Brushes.Green, intPixelX * sngZoom - sngZoom, intPixelY * sngZoom - sngZoom, sngZoom, sngZoom)
+            grfMap.DrawArc(Pens.Green, intPixelX * sngZoom - sngZoom, intPixelY * sngZoom - sngZoom, sngZoom, sngZoom, 0, 360)
+            grfMap.FillEllipse(Brushes.Green, intPixelX * sngZoom - sngZoom, intPixelY * sngZoom - sngZoom, sngZoom, sngZoom)
         End If
 
-        GotABotClass.myMap.CreateGraphics.Flush()
-        GotABotClass.myMap.CreateGraphics.Dispose()
+        grfMap.Flush()
+        grfMap.Dispose()
 
     End Sub
 
@@ -509,16 +519,17 @@ Module modMapDraw
 
         intBotRadius = CInt(Int(sngBotDiameter / sngGridSize * sngZoom / 2))
 
+        Dim grfMap As Graphics = GotABotClass.myMap.CreateGraphics
         If boolNearWall Then
-            GotABotClass.myMap.CreateGraphics.DrawArc(Pens.Yellow, intPathX * sngZoom - intBotRadius, intPathY * sngZoom - intBotRadius, sngBotDiameter / sngGridSize * sngZoom, sngBotDiameter / sngGridSize * sngZoom, 0, 360)
-            GotABotClass.myMap.CreateGraphics.FillEllipse(Brushes.Yellow, intPathX * sngZoom - intBotRadius, intPathY * sngZoom - intBotRadius, sngBotDiameter / sngGridSize * sngZoom, sngBotDiameter / sngGridSize * sngZoom)
+            grfMap.DrawArc(Pens.Yellow, intPathX * sngZoom - intBotRadius, intPathY * sngZoom - intBotRadius, sngBotDiameter / sngGridSize * sngZoom, sngBotDiameter / sngGridSize * sngZoom, 0, 360)
+            grfMap.FillEllipse(Brushes.Yellow, intPathX * sngZoom - intBotRadius, intPathY * sngZoom - intBotRadius, sngBotDiameter / sngGridSize * sngZoom, sngBotDiameter / sngGridSize * sngZoom)
         Else
-            GotABotClass.myMap.CreateGraphics.DrawArc(Pens.Yellow, intPathX * sngZoom - intBotRadius, intPathY * sngZoom - intBotRadius, (sngBotDiameter / sngGridSize) * sngZoom, (sngBotDiameter / sngGridSize) * sngZoom, 0, 360)
-            GotABotClass.myMap.CreateGraphics.FillEllipse(Brushes.Yellow, intPathX * sngZoom - intBotRadius, intPathY * sngZoom - intBotRadius, sngBotDiameter / sngGridSize * sngZoom, sngBotDiameter / sngGridSize * sngZoom)
+            grfMap.DrawArc(Pens.Yellow, intPathX * sngZoom - intBotRadius, intPathY * sngZoom - intBotRadius, (sngBotDiameter / sngGridSize) * sngZoom, (sngBotDiameter / sngGridSize) * sngZoom, 0, 360)
+            grfMap.FillEllipse(Brushes.Yellow, intPathX * sngZoom - intBotRadius, intPathY * sngZoom - intBotRadius, sngBotDiameter / sngGridSize * sngZoom, sngBotDiameter / sngGridSize * sngZoom)
         End If
 
-        GotABotClass.myMap.CreateGraphics.Flush()
-        GotABotClass.myMap.CreateGraphics.Dispose()
+        grfMap.Flush()
+        grfMap.Dispose()
 
     End Sub
 
@@ -535,16 +546,17 @@ Module modMapDraw
         'Update Pose within boundaries
         tmcMapLocation = ftnCheckMapArrayLimits(tmcMapLocation)
 
+        Dim grfMap As Graphics = GotABotClass.myMap.CreateGraphics
         'Convert to display screen coordinates
         If tmcMapLocation.X = 0 And tmcMapLocation.Y = 0 Then
             'Bot not initialized yet
         Else
-            GotABotClass.myMap.CreateGraphics.DrawArc(Pens.Lime, (tmcMapLocation.X) * sngZoom - 5 * sngZoom / 2, (tmcMapLocation.Y) * sngZoom - 5 * sngZoom / 2, 5 * sngZoom, 5 * sngZoom, 0, 360)
-            GotABotClass.myMap.CreateGraphics.FillEllipse(Brushes.Lime, (tmcMapLocation.X) * sngZoom - 5 * sngZoom / 2, (tmcMapLocation.Y) * sngZoom - 5 * sngZoom / 2, 5 * sngZoom, 5 * sngZoom)
+            grfMap.DrawArc(Pens.Lime, (tmcMapLocation.X) * sngZoom - 5 * sngZoom / 2, (tmcMapLocation.Y) * sngZoom - 5 * sngZoom / 2, 5 * sngZoom, 5 * sngZoom, 0, 360)
+            grfMap.FillEllipse(Brushes.Lime, (tmcMapLocation.X) * sngZoom - 5 * sngZoom / 2, (tmcMapLocation.Y) * sngZoom - 5 * sngZoom / 2, 5 * sngZoom, 5 * sngZoom)
         End If
 
-        GotABotClass.myMap.CreateGraphics.Flush()
-        GotABotClass.myMap.CreateGraphics.Dispose()
+        grfMap.Flush()
+        grfMap.Dispose()
 
     End Sub
 
@@ -572,16 +584,17 @@ Module modMapDraw
             'Update Pose within boundaries
             tmcMapLocation = ftnCheckMapArrayLimits(tmcMapLocation)
 
+            Dim grfMap As Graphics = GotABotClass.myMap.CreateGraphics
             'Convert to display screen coordinates
             If tmcMapLocation.X = 0 And tmcMapLocation.Y = 0 Then
                 'Bot not initialized yet
             Else
-                GotABotClass.myMap.CreateGraphics.DrawArc(Pens.Red, tmcMapLocation.X * sngZoom - 5 * sngZoom / 2, tmcMapLocation.Y * sngZoom - 5 * sngZoom / 2, 5 * sngZoom, 5 * sngZoom, 0, 360)
-                GotABotClass.myMap.CreateGraphics.FillEllipse(Brushes.Red, tmcMapLocation.X * sngZoom - 5 * sngZoom / 2, tmcMapLocation.Y * sngZoom - 5 * sngZoom / 2, 5 * sngZoom, 5 * sngZoom)
+                grfMap.DrawArc(Pens.Red, tmcMapLocation.X * sngZoom - 5 * sngZoom / 2, tmcMapLocation.Y * sngZoom - 5 * sngZoom / 2, 5 * sngZoom, 5 * sngZoom, 0, 360)
+                grfMap.FillEllipse(Brushes.Red, tmcMapLocation.X * sngZoom - 5 * sngZoom / 2, tmcMapLocation.Y * sngZoom - 5 * sngZoom / 2, 5 * sngZoom, 5 * sngZoom)
             End If
 
-            GotABotClass.myMap.CreateGraphics.Flush()
-            GotABotClass.myMap.CreateGraphics.Dispose()
+            grfMap.Flush()
+            grfMap.Dispose()
         End If
 
     End Sub
@@ -596,16 +609,17 @@ Module modMapDraw
         'Update Pose within boundaries
         tmcMapLocation = ftnCheckMapArrayLimits(tmcMapLocation)
 
+        Dim grfMap As Graphics = GotABotClass.myMap.CreateGraphics
         'Convert to display screen coordinates
         If tmcMapLocation.X = 0 And tmcMapLocation.Y = 0 Then
             'Bot not initialized yet
         Else
-            GotABotClass.myMap.CreateGraphics.DrawArc(Pens.Purple, tmcMapLocation.X * sngZoom - 5 * sngZoom / 2, tmcMapLocation.Y * sngZoom - 5 * sngZoom / 2, 5 * sngZoom, 5 * sngZoom, 0, 360)
-            GotABotClass.myMap.CreateGraphics.FillEllipse(Brushes.Purple, tmcMapLocation.X * sngZoom - 5 * sngZoom / 2, tmcMapLocation.Y * sngZoom - 5 * sngZoom / 2, 5 * sngZoom, 5 * sngZoom)
+            grfMap.DrawArc(Pens.Purple, tmcMapLocation.X * sngZoom - 5 * sngZoom / 2, tmcMapLocation.Y * sngZoom - 5 * sngZoom / 2, 5 * sngZoom, 5 * sngZoom, 0, 360)
+            grfMap.FillEllipse(Brushes.Purple, tmcMapLocation.X * sngZoom - 5 * sngZoom / 2, tmcMapLocation.Y * sngZoom - 5 * sngZoom / 2, 5 * sngZoom, 5 * sngZoom)
         End If
 
-        GotABotClass.myMap.CreateGraphics.Flush()
-        GotABotClass.myMap.CreateGraphics.Dispose()
+        grfMap.Flush()
+        grfMap.Dispose()
 
     End Sub
 
@@ -618,16 +632,17 @@ Module modMapDraw
         'Update Pose within boundaries
         tmcMapLocation = ftnCheckMapArrayLimits(tmcMapLocation)
 
+        Dim grfMap As Graphics = GotABotClass.myMap.CreateGraphics
         'Convert to display screen coordinates
         If tmcMapLocation.X = 0 And tmcMapLocation.Y = 0 Then
             'Bot not initialized yet
         Else
-            GotABotClass.myMap.CreateGraphics.DrawArc(Pens.Yellow, tmcMapLocation.X * sngZoom - 5 * sngZoom / 2, tmcMapLocation.Y * sngZoom - 5 * sngZoom / 2, 5 * sngZoom, 5 * sngZoom, 0, 360)
-            GotABotClass.myMap.CreateGraphics.FillEllipse(Brushes.Yellow, tmcMapLocation.X * sngZoom - 5 * sngZoom / 2, tmcMapLocation.Y * sngZoom - 5 * sngZoom / 2, 5 * sngZoom, 5 * sngZoom)
+            grfMap.DrawArc(Pens.Yellow, tmcMapLocation.X * sngZoom - 5 * sngZoom / 2, tmcMapLocation.Y * sngZoom - 5 * sngZoom / 2, 5 * sngZoom, 5 * sngZoom, 0, 360)
+            grfMap.FillEllipse(Brushes.Yellow, tmcMapLocation.X * sngZoom - 5 * sngZoom / 2, tmcMapLocation.Y * sngZoom - 5 * sngZoom / 2, 5 * sngZoom, 5 * sngZoom)
         End If
 
-        GotABotClass.myMap.CreateGraphics.Flush()
-        GotABotClass.myMap.CreateGraphics.Dispose()
+        grfMap.Flush()
+        grfMap.Dispose()
 
     End Sub
 
@@ -651,16 +666,17 @@ Module modMapDraw
             'Update Pose within boundaries
             tmcMapLocation = ftnCheckMapArrayLimits(tmcMapLocation)
 
+            Dim grfMap As Graphics = GotABotClass.myMap.CreateGraphics
             'Convert to display screen coordinates
             If tmcMapLocation.X = 0 And tmcMapLocation.Y = 0 Then
                 'Bot not initialized yet
             Else
-                GotABotClass.myMap.CreateGraphics.DrawArc(Pens.Blue, tmcMapLocation.X * sngZoom - 5 * sngZoom / 2, tmcMapLocation.Y * sngZoom - 5 * sngZoom / 2, 5 * sngZoom, 5 * sngZoom, 0, 360)
-                GotABotClass.myMap.CreateGraphics.FillEllipse(Brushes.Blue, tmcMapLocation.X * sngZoom - 5 * sngZoom / 2, tmcMapLocation.Y * sngZoom - 5 * sngZoom / 2, 5 * sngZoom, 5 * sngZoom)
+                grfMap.DrawArc(Pens.Blue, tmcMapLocation.X * sngZoom - 5 * sngZoom / 2, tmcMapLocation.Y * sngZoom - 5 * sngZoom / 2, 5 * sngZoom, 5 * sngZoom, 0, 360)
+                grfMap.FillEllipse(Brushes.Blue, tmcMapLocation.X * sngZoom - 5 * sngZoom / 2, tmcMapLocation.Y * sngZoom - 5 * sngZoom / 2, 5 * sngZoom, 5 * sngZoom)
             End If
 
-            GotABotClass.myMap.CreateGraphics.Flush()
-            GotABotClass.myMap.CreateGraphics.Dispose()
+            grfMap.Flush()
+            grfMap.Dispose()
         End If
 
     End Sub
@@ -685,16 +701,17 @@ Module modMapDraw
 
         tmcBumperLocation = ftnLocationFromBot(sngRelativeAngle, sngBotDiameter / 2)
 
+        Dim grfMap As Graphics = GotABotClass.myMap.CreateGraphics
         'Convert to display screen coordinates
         If tmcBumperLocation.X = 0 And tmcBumperLocation.Y = 0 Then
             'Bot not initialized yet
         Else
-            GotABotClass.myMap.CreateGraphics.DrawArc(Pens.Red, tmcBumperLocation.X * sngZoom - sngBumperD / 2, tmcBumperLocation.Y * sngZoom - sngBumperD / 2, sngBumperD, sngBumperD, 0, 360)
-            GotABotClass.myMap.CreateGraphics.FillEllipse(Brushes.Red, tmcBumperLocation.X * sngZoom - sngBumperD / 2, tmcBumperLocation.Y * sngZoom - sngBumperD / 2, sngBumperD, sngBumperD)
+            grfMap.DrawArc(Pens.Red, tmcBumperLocation.X * sngZoom - sngBumperD / 2, tmcBumperLocation.Y * sngZoom - sngBumperD / 2, sngBumperD, sngBumperD, 0, 360)
+            grfMap.FillEllipse(Brushes.Red, tmcBumperLocation.X * sngZoom - sngBumperD / 2, tmcBumperLocation.Y * sngZoom - sngBumperD / 2, sngBumperD, sngBumperD)
         End If
 
-        GotABotClass.myMap.CreateGraphics.Flush()
-        GotABotClass.myMap.CreateGraphics.Dispose()
+        grfMap.Flush()
+        grfMap.Dispose()
 
     End Sub
 
