@@ -198,7 +198,6 @@ Module modBotMovementControl
 
                 '================Update position and uncertainty sources in Debug window====================
                 ftnExecuteMove = ftnLocalizeUsingDeadReckoning(ftnExecuteMove, 0)
-                sngMoveDistanceOrAngle = 0.0!
                 frmDebug.WritePose("       Pose Derived From Dead Reckoning", ftnExecuteMove)
                 ftnExecuteMove = ftnPoseFromOdometry(ftnExecuteMove, tbpStartingPose)
                 ftnExecuteMove = ftnCheckForMoveComError(ftnExecuteMove, strResponse)
@@ -267,7 +266,9 @@ Module modBotMovementControl
             ' below the pose's orientation uncertainty replaces this one.
             intCompassUncertainty = 5555
 
-            If ftnAmIStuck(ftnPostMovement, strTypeOfMove, sngMoveDistanceOrAngle, tbpStartingBotpose) Then
+            ' ftnExecuteMove has cleared sngMoveDistanceOrAngle, so the commanded turn is taken from
+            ' the heading ftnBotTurn expected.
+            If ftnAmIStuck(ftnPostMovement, strTypeOfMove, ftnAngleDifference(sngExpectedOrientationAfterMove, tbpStartingBotpose.Orientation), tbpStartingBotpose) Then
                 ftnPostMovement = ftnGetUnStuck(ftnPostMovement, strTypeOfMove)
             End If
 
@@ -434,10 +435,10 @@ Terminate:
             ' forward move.
             If strTypeOfMove = "Turn" Then
                 ftnGetUnStuck = ftnBotFwd(tbpEstimatedPose, ftnInchesToMapUnits(6))
-                ftnGetUnStuck = ftnBotFwd(tbpEstimatedPose, -ftnInchesToMapUnits(2))
+                ftnGetUnStuck = ftnBotFwd(ftnGetUnStuck, -ftnInchesToMapUnits(2))
             ElseIf strTypeOfMove = "Fwd" Then
                 ftnGetUnStuck = ftnBotFwd(tbpEstimatedPose, -ftnInchesToMapUnits(6))
-                ftnGetUnStuck = ftnBotFwd(tbpEstimatedPose, ftnInchesToMapUnits(2))
+                ftnGetUnStuck = ftnBotFwd(ftnGetUnStuck, ftnInchesToMapUnits(2))
             End If
 
             subDoEventsIfMainThread()

@@ -114,6 +114,7 @@ Module modCollision
     ''' </summary>
     Public Function ftnCollisionRecovery(ByVal tbpEstimatedPose As typeBotPose) As typeBotPose
         On Error Resume Next
+        ftnCollisionRecovery = tbpEstimatedPose
         ' In STOP mode no recovery moves are made, but the localize, compass and battery steps at
         ' the end still run.
         If Not boolStop Then

@@ -170,7 +170,7 @@ Module modDriveToDestination
                 Case "Stop"
                     tbpBotPose = ftnBotStop(tbpBotPose)
             End Select
-        ElseIf Not boolStop Then
+        ElseIf Not boolStop And Not boolShutDown Then
             frmDebug.subWriteLogs(Color.Red, Now & " ***** Obstacle detected.  Backing up. ***************************")
             sngMoveDistanceOrAngle = -ftnInchesToMapUnits(6)
             tbpBotPose = ftnBotFwd(tbpBotPose, sngMoveDistanceOrAngle)

@@ -81,10 +81,11 @@ Module modLocalize2Dscan
                     End If
                     Call subDoEventsIfMainThread
                 End If
+                ' Only the call that set the flag clears it, so a re-entrant call that timed out
+                ' or found no Kinect leaves a running localization flagged.
+                bool2DScanLocalizationInProgress = False
             End If
         End If
-        ' The flag is cleared on every path, including the timeout and not-connected paths.
-        bool2DScanLocalizationInProgress = False
     End Function
     Public Sub subDrawScanVectors(ByVal tbpPose As typeBotPose, ByVal boolGreen As Boolean)
         On Error Resume Next

@@ -131,7 +131,7 @@ Public Module modLocalizeMoving2Dscan
 
                                     'See if the DR Pose is within 10-degrees of the angle computed when the move was initiated.
                                     'If it is not then the Bot has moved enough for a scan-localization to be performed.
-                                    sngStartingOrientation = ftnConvertTo180(tbpDRPose.Orientation + sngMoveDistanceOrAngle)
+                                    sngStartingOrientation = ftnConvertTo180(tbpStartingPose.Orientation + sngMoveDistanceOrAngle)
                                     ' Wrapping the difference keeps a crossing of the ±180 seam
                                     ' from looking large. For 175 and -175 the raw difference of
                                     ' 350 wraps to -10, whose absolute value is 10.

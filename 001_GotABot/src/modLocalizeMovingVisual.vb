@@ -169,7 +169,7 @@ Module modLocalizeMovingVisual
             boolValidLocation = False
 
             'Localize the Bot using Dead Reckoning.
-            tbpDRPose = ftnLocalizeUsingDeadReckoning(tbpDRPose, 0.9)
+            tbpDRPose = ftnLocalizeUsingDeadReckoning(tbpPose, 0.9)
 
             ' The camera range must exceed 15 inches and the start-to-landmark distance must
             ' exceed 10 inches. Otherwise the DR pose is returned as not valid.

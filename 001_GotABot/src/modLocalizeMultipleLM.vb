@@ -165,7 +165,7 @@ Module modLocalizeMultipleLM
 
         ' A stop or shutdown ends the count early, and the landmarks are then chosen from a
         ' partial count.
-        Do While tmpRecognizedImagesQueue.Count > 1 And Not boolStop And Not boolShutDown
+        Do While tmpRecognizedImagesQueue.Count > 0 And Not boolStop And Not boolShutDown
             strImageData = Convert.ToString(tmpRecognizedImagesQueue.Dequeue())
 
             If strImageData <> "" Then
@@ -174,8 +174,9 @@ Module modLocalizeMultipleLM
 
                 tlmLandMark = ftnGetLandMarkDetails(tirDecodedImageString.Name, tirDecodedImageString.intNumber)
 
-                ' A recognition counts only while the bot lies in that landmark's valid region.
-                If ftnBotWithinLMValidRegion(tlmLandMark) Then
+                ' A recognition counts only while the bot lies in that landmark's valid region, and
+                ' only for a name found in the table (an unknown name leaves the last entry).
+                If ftnBotWithinLMValidRegion(tlmLandMark) And tlmLandMark.LandMarkName = tirDecodedImageString.Name Then
                     intLMHits(tirDecodedImageString.intNumber) += 1
                     ' The count is incremented first, so the first hit averages to the new value
                     ' alone: (0 * 0 + r) / 1 = r. Ranges are converted with CInt, so any fraction
@@ -192,7 +193,7 @@ Module modLocalizeMultipleLM
         ' Starting both thresholds at 1 means a landmark needs at least two hits to be chosen.
         intFirst = 1
         intSecond = 1
-        For intIndex = 0 To UBound(tlmLandMarkArray) - 2
+        For intIndex = 0 To UBound(tlmLandMarkArray)
             ' A new leader pushes the old leader and its count into second place, so one pass
             ' keeps both places in order.
             If intLMHits(intIndex) > intFirst Then

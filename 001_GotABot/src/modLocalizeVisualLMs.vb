@@ -164,7 +164,7 @@ Module modLocalizeVisualLMs
         sngRelativeLMAngle = ftnRelativeLandMarkBearing(ImageRecognized)
 
         ' increment recognized count for this LM (if name in derived from name provided)
-        tlmLandMarkArray(ImageRecognized.intNumber).LandMarkRecognized += 1
+        If tlmLMRecognised.LandMarkName = ImageRecognized.Name And Not ImageRecognized.Name = "" Then tlmLandMarkArray(ImageRecognized.intNumber).LandMarkRecognized += 1
 
         ' update the LM edit form
         If Not (boolBotIsMoving) And (frmLandMarkEdit.Visible) And (GotABotClass.InvokeRequired = False) Then

@@ -368,7 +368,7 @@ Module modNavigationPath
                 ElseIf (sngDistanceBetweenLocations >= ftnInchesToMapUnits(40) * sngBotMovementAccuracy) And (byteTraversabilitySensorData > 32 - intBufferSpaceMaxSize + 2) Then
                     boolClearPath = False
                     Exit For
-                ElseIf ((sngDistanceBetweenLocations >= ftnInchesToMapUnits(12) * sngBotMovementAccuracy) Or (ftnMapUnitsToInches(tbpBotPose.LocationUncertainty.X + tbpBotPose.LocationUncertainty.Y) * sngGridSize > ftnInchesToMapUnits(23))) And (byteTraversabilitySensorData > (32 - intBufferSpaceMaxSize) + 2) Then
+                ElseIf ((sngDistanceBetweenLocations >= ftnInchesToMapUnits(12) * sngBotMovementAccuracy) Or (ftnMapUnitsToInches(tbpBotPose.LocationUncertainty.X + tbpBotPose.LocationUncertainty.Y) * sngGridSize > ftnInchesToMapUnits(23))) And (byteTraversabilitySensorData > (32 - intBufferSpaceMaxSize) + 5) Then
                     boolClearPath = False
                     Exit For
                 ElseIf (ftnMapUnitsToInches(tbpBotPose.LocationUncertainty.X + tbpBotPose.LocationUncertainty.Y) * sngGridSize > ftnInchesToMapUnits(23)) And (byteTraversabilitySensorData > (32 - intBufferSpaceMaxSize) + 2) Then

@@ -73,15 +73,16 @@ Module modObstacle
                         GotABotClass.subUpdateStatusLine()
                         frmDebug.subWriteLogs(Color.Green, intDrivingSequenceNumber & ": " & "Avoiding Obstacle - Turning Left")
                         ' Closer obstacles and later attempts give larger turns. A range of 24
-                        ' inches on the second pass gives 10*(12/24) + 10 = 15 degrees.
-                        tbpEstimatedPose = ftnBotTurn(tbpEstimatedPose, 10 * (ftnInchesToMapUnits(12) / trvObstacleVector.sngRange) + intTurnCount * 10, False)
+                        ' inches on the second pass gives 10*(12/24) + 10 = 15 degrees. A range
+                        ' under the bot radius (an IR hit gives 0) counts as the radius.
+                        tbpEstimatedPose = ftnBotTurn(tbpEstimatedPose, 10 * (ftnInchesToMapUnits(12) / ftnMaxValue(trvObstacleVector.sngRange, sngBotRadius)) + intTurnCount * 10, False)
                     Else
                         '*********************************   Obstacle on the left or same poitn twice, so turn Right
 
                         boolLeftTurn = False
                         ' Right turns use a larger base factor than left turns. A range of 24
                         ' inches on the first pass gives -7.5 degrees.
-                        tbpEstimatedPose = ftnBotTurn(tbpEstimatedPose, -15 * (ftnInchesToMapUnits(12) / trvObstacleVector.sngRange) - intTurnCount * 10, False)
+                        tbpEstimatedPose = ftnBotTurn(tbpEstimatedPose, -15 * (ftnInchesToMapUnits(12) / ftnMaxValue(trvObstacleVector.sngRange, sngBotRadius)) - intTurnCount * 10, False)
                         strStatusDriving = intDrivingSequenceNumber & ":  Avoiding Obstacle - Turning Right"
                         GotABotClass.subUpdateStatusLine()
                         frmDebug.subWriteLogs(Color.Green, intDrivingSequenceNumber & ": " & "Avoiding Obstacle - Turning Right")

@@ -1,6 +1,6 @@
 Imports Xunit
 
-' Localizing from a Kinect 2D scan of a flat wall.
+' Localizing from a Kinect 2D scan of a flat wall, and choosing landmarks from their sightings.
 <Collection("GotABot")>
 Public Class LocalizeTests
     Public Sub New()
@@ -44,6 +44,36 @@ Public Class LocalizeTests
         Finally
             boolBotIsMoving = False
             tmcScanVectorOffset = tmcOffsetSaved
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub LastLandmarksInTheTableCanBeTheMostRecognized()
+        ' The two landmarks seen most often are the last two entries of the table.
+        Dim tlmSaved() As typeLandMark = CType(tlmLandMarkArray.Clone(), typeLandMark())
+        Dim objQueueSaved() As Object = RecognizedImagesQueue.ToArray()
+        Try
+            tbpBotPose = ftnPose(60, 45, 0)
+            Dim intLast As Integer = UBound(tlmLandMarkArray)
+            RecognizedImagesQueue.Clear()
+            For intNumber As Integer = intLast - 1 To intLast
+                tlmLandMarkArray(intNumber).LandMarkName = "Glyph" & intNumber
+                tlmLandMarkArray(intNumber).LandMarkValidRegion = New System.Drawing.Rectangle(0, 0, 200, 200)
+                For intCount As Integer = 1 To 3
+                    RecognizedImagesQueue.Enqueue("object ""Glyph" & intNumber & """ 70 100 320 200 100")
+                Next
+            Next
+            Dim tirFirst, tirSecond As typeImageRecognized
+            subFindMostRecognizedLandMarks(tirFirst, tirSecond)
+            Dim strNames() As String = {tirFirst.Name, tirSecond.Name}
+            Array.Sort(strNames)
+            Assert.Equal({"Glyph" & (intLast - 1), "Glyph" & intLast}, strNames)
+        Finally
+            tlmSaved.CopyTo(tlmLandMarkArray, 0)
+            RecognizedImagesQueue.Clear()
+            For Each objEntry As Object In objQueueSaved
+                RecognizedImagesQueue.Enqueue(objEntry)
+            Next
         End Try
     End Sub
 End Class
