@@ -69,6 +69,9 @@ Public Class frmGotAKinect
     End Sub
 
     Private Sub Form_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown
+        ' The sensor refuses a tilt beyond its range, too frequent tilts, or any tilt without a
+        ' sensor; such a key press is skipped.
+        On Error Resume Next
         If e.KeyCode = Keys.Down Then
 
         End If

@@ -351,6 +351,8 @@ Module modApiIF
                 Dim serverEndPoint As System.Net.IPEndPoint = New System.Net.IPEndPoint(ipAddress, 9060)
                 Dim listeningSocket As System.Net.Sockets.Socket = New System.Net.Sockets.Socket(System.Net.Sockets.AddressFamily.InterNetwork, System.Net.Sockets.SocketType.Stream, System.Net.Sockets.ProtocolType.Tcp)
                 boolTimeOut = False
+                ' Both branches below make a new socket, so this first one is released.
+                listeningSocket.Close()
 
                 If System.Net.Sockets.Socket.OSSupportsIPv6 Then
                     ' Server offers to respond to both Ipv6 and IPv4 (it's a feature of a connection, not a socket)
@@ -419,7 +421,10 @@ Module modApiIF
                     Threading.Thread.Sleep(50)
                     bytes = New [Byte](128) {}
                     bytesRecd = 0
+                    Err.Clear()
                     bytesRecd = listener.Receive(bytes)
+                    ' No bytes without a time-out error: the client closed the link, so the next one is accepted.
+                    If bytesRecd = 0 And Err.Number = 0 Then Exit While
                     dataPort = dataPort + System.Text.Encoding.ASCII.GetString(bytes, 0, bytesRecd)
                     ' receive and and append dataports until we get a cariage return \r Line feed \n String 
                     ' then we have a complete host message see if we should act upon them.

@@ -307,9 +307,12 @@ Module modKinect
 
             End If
 
+        Else
+            ' A frame skipped by the guard leaves the flag to the pass that set it.
+            Exit Sub
         End If
 
-        ' The guard flag is cleared on every exit, including when the frame was skipped.
+        ' The guard flag is cleared when the pass that set it ends.
         boolGetKinectDataRunning = False
 
     End Sub
@@ -318,7 +321,9 @@ Module modKinect
         On Error Resume Next
         ' let frmGotAKinect reply to a face request
 
-        If Not boolFaceInProgress And sensor.IsRunning And strKinectStream = "Face" And e.OpenColorImageFrame() IsNot Nothing And sensor.Status = KinectStatus.Connected Then
+        ' The frame is opened once and disposed on every path, so the sensor can reuse its buffer.
+        Dim frmColorFrame As ColorImageFrame = e.OpenColorImageFrame()
+        If Not boolFaceInProgress And sensor.IsRunning And strKinectStream = "Face" And frmColorFrame IsNot Nothing And sensor.Status = KinectStatus.Connected Then
             ' Re-entry guard: the DoEvents calls below can deliver another colour frame before
             ' this pass ends.
             boolFaceInProgress = True
@@ -326,7 +331,7 @@ Module modKinect
             Dim bmpColorFrame As Bitmap
             Dim sngTiltOffsetDegrees As Integer
             Dim intColorFrameNumber As Integer = 0
-            bmpColorFrame = ftnImageFrameToBmp(e.OpenColorImageFrame())
+            bmpColorFrame = ftnImageFrameToBmp(frmColorFrame)
             e.OpenColorImageFrame.Dispose()
 
             Dim tfcFaceCenter As typeFaceCoordinate
@@ -401,6 +406,8 @@ Module modKinect
             boolFaceInProgress = False
 
         End If
+        ' A skipped frame is released here; a used one was already disposed by ftnImageFrameToBmp.
+        frmColorFrame.Dispose()
 
     End Sub
 

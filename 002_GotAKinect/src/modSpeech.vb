@@ -28,7 +28,7 @@ Module modSpeech
         "six", "seven", "eight", "nine", "ten", "zero", "eleven", "twelve", "thirteen", _
         "fourteen", "fifteen", "sixteen", "seventeen", "eighteen", "nineteen", _
         "teen", "twenty", "thirty", "forty", "fifty", "sixty", "seventy", "eighty", "ninety", _
-        "hundred", "thousand", "million", "newscast", "npr", "bbc", "foxnews", "batchfile", "funny", "gotabot", "thankyou", "goodbye", "hello")
+        "hundred", "thousand", "million", "newscast", "npr", "bbc", "foxnews", "batchfile", "proceed", "funny", "gotabot", "thankyou", "goodbye", "hello")
 
         strr.Add(choices)
 

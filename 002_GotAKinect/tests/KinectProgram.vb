@@ -1,5 +1,6 @@
 Imports System.IO
 Imports System.Net.Sockets
+Imports System.Reflection
 Imports System.Text
 Imports System.Threading
 Imports System.Windows.Forms
@@ -86,6 +87,16 @@ Public Class KinectProgram
         Loop
         Return reply
     End Function
+
+    ''' <summary>Runs the action on GotAKinect's UI thread, as its timers, keys and sensor frames run.</summary>
+    Public Sub OnUi(action As Action)
+        form.Invoke(action)
+    End Sub
+
+    ''' <summary>Presses a key on GotAKinect's window, as the keyboard does.</summary>
+    Public Sub PressKey(key As Keys)
+        OnUi(Sub() GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(form, {New KeyEventArgs(key)}))
+    End Sub
 
     ''' <summary>Says a phrase (a line appended to the voice file) and returns the voice command it made.</summary>
     Public Function Say(strPhrase As String) As String

@@ -1,3 +1,5 @@
+Imports System.IO
+Imports System.Threading
 Imports Xunit
 
 ' Phrases appended to the voice file, as the recognizer hears them, and the commands they compose.
@@ -34,5 +36,16 @@ Public Class VoiceTests
     <Fact>
     Public Sub CommaSeparatesTheCoordinates()
         Assert.Equal("command move 100, 50 degrees OK", kinect.Say("gotabot destination one hundred comma fifty degrees"))
+    End Sub
+
+    <Fact>
+    Public Sub BatchFileCommandRunsOnProceed()
+        ' A batch command is run by GotAKinect itself, not handed out; the status then names the file.
+        File.AppendAllText(KinectProgram.VoiceFile, "gotabot batchfile three proceed" & vbLf)
+        Dim deadline As Date = Now.AddSeconds(5)
+        Do Until Global.GotAKinect.strVoiceCommand = "batch file started: kbatch3.bat" Or Now > deadline
+            Thread.Sleep(100)
+        Loop
+        Assert.Equal("batch file started: kbatch3.bat", Global.GotAKinect.strVoiceCommand)
     End Sub
 End Class

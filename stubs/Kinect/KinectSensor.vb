@@ -2,6 +2,8 @@
 ' accelerometer readings come from files in the working directory (KinectDepth.txt, KinectColor.png/.jpg/.bmp,
 ' KinectAccelerometer.txt). While started it delivers a frame of each enabled stream every 200 ms, raised on the
 ' thread that first asked for KinectSensor.KinectSensors (the UI thread of a WinForms program).
+' As with the real sensor, an opened colour frame holds one of the stream's two frame buffers until it is
+' disposed: while both are held no colour frame is delivered.
 Imports System.Collections.ObjectModel
 Imports System.Drawing
 Imports System.Drawing.Imaging
@@ -134,8 +136,12 @@ Namespace Microsoft.Kinect
     Public Class ColorImageFrame
         Implements IDisposable
         Private ReadOnly _bytes As Byte()
-        Friend Sub New(bytes As Byte())
+        Private ReadOnly _sensor As KinectSensor
+        Private _disposed As Integer
+        Friend Sub New(bytes As Byte(), sensor As KinectSensor)
             _bytes = bytes
+            _sensor = sensor
+            Interlocked.Increment(sensor.HeldColorFrames)
         End Sub
         Public ReadOnly Property Width As Integer = KinectSensor.FrameWidth
         Public ReadOnly Property Height As Integer = KinectSensor.FrameHeight
@@ -149,7 +155,9 @@ Namespace Microsoft.Kinect
         Public Sub CopyPixelDataTo(pixelData As Byte())
             Array.Copy(_bytes, pixelData, Math.Min(pixelData.Length, _bytes.Length))
         End Sub
+        ''' <summary>Gives the frame buffer back to the sensor (once, however often it is called).</summary>
         Public Sub Dispose() Implements IDisposable.Dispose
+            If Interlocked.Exchange(_disposed, 1) = 0 Then Interlocked.Decrement(_sensor.HeldColorFrames)
         End Sub
     End Class
 
@@ -167,11 +175,14 @@ Namespace Microsoft.Kinect
     Public Class ColorImageFrameReadyEventArgs
         Inherits EventArgs
         Private ReadOnly _bytes As Byte()
-        Friend Sub New(bytes As Byte())
+        Private ReadOnly _sensor As KinectSensor
+        Friend Sub New(bytes As Byte(), sensor As KinectSensor)
             _bytes = bytes
+            _sensor = sensor
         End Sub
+        ''' <summary>A new frame holding a frame buffer until it is disposed.</summary>
         Public Function OpenColorImageFrame() As ColorImageFrame
-            Return New ColorImageFrame(_bytes)
+            Return New ColorImageFrame(_bytes, _sensor)
         End Function
     End Class
 
@@ -179,6 +190,7 @@ Namespace Microsoft.Kinect
         Friend Const FrameWidth As Integer = 640
         Friend Const FrameHeight As Integer = 480
         Private Const FrameIntervalMs As Integer = 200
+        Private Const FrameBuffers As Integer = 2
         Public Const MinElevationAngle As Integer = -27
         Public Const MaxElevationAngle As Integer = 27
 
@@ -216,6 +228,8 @@ Namespace Microsoft.Kinect
         Private _running As Boolean
         Private _postPending As Integer
         Private _elevation As Integer
+        ' colour frames opened and not yet disposed
+        Friend HeldColorFrames As Integer
 
         ' file caches: the parsed contents and the last write time they were read at
         Private _depthTime As DateTime = DateTime.MinValue
@@ -318,8 +332,8 @@ Namespace Microsoft.Kinect
             If depths IsNot Nothing AndAlso DepthStream.IsEnabled Then
                 RaiseEvent DepthFrameReady(Me, New DepthImageFrameReadyEventArgs(depths))
             End If
-            If colour IsNot Nothing AndAlso ColorStream.IsEnabled AndAlso _running Then
-                RaiseEvent ColorFrameReady(Me, New ColorImageFrameReadyEventArgs(colour))
+            If colour IsNot Nothing AndAlso ColorStream.IsEnabled AndAlso _running AndAlso HeldColorFrames < FrameBuffers Then
+                RaiseEvent ColorFrameReady(Me, New ColorImageFrameReadyEventArgs(colour, Me))
             End If
         End Sub
 
