@@ -349,6 +349,10 @@ Module modAPICommands
 
       End If
 
+      ' A step that failed (e.g. an orientation too large for a Short) left the state unchanged:
+      ' the reply says so instead of OK.
+      If Err.Number <> 0 Then strAPIMessage = "ERROR  " & Err.Description
+
       strAPIMessage = strAPIMessage & " >"
       ftnAPICommands = strAPIMessage
 

@@ -64,7 +64,7 @@ Module modIF_Api1_Server
                 sListener.Close()
                 AClientSocket.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, 1)
                 AClientSocket.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReceiveTimeout, 1000)
-                data = Nothing
+                data = ""   ' empty, not Nothing: a first poll with no bytes must not make a command of a null buffer
                 Connected = AClientSocket.Connected
                 Do Until boolShutDown = True Or boolTimeOut = True Or AClientSocket.Connected = False
                     Thread.Sleep(50)
@@ -173,7 +173,7 @@ Module modIF_Api2_Server
                 sListener.Close()
                 AClientSocket.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, 1)
                 AClientSocket.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReceiveTimeout, 1000)
-                data = Nothing
+                data = ""   ' empty, not Nothing: a first poll with no bytes must not make a command of a null buffer
                 Connected = AClientSocket.Connected
                 Do Until boolShutDown = True Or boolTimeOut = True Or AClientSocket.Connected = False
                     Thread.Sleep(50)

@@ -105,7 +105,7 @@ Module modIF_BotTop
         On Error Resume Next
         ftnGetPosition = "ERROR :"
         If boolRoboRealmBotSelected Then
-            ftnGetPosition = "OK"
+            ftnGetPosition = "OK "
             ftnGetPosition = ftnGetPosition & tbpBotPose.Location.X.ToString
             ftnGetPosition = ftnGetPosition & " " & tbpBotPose.Location.Y.ToString
         ElseIf boolER1Selected Then

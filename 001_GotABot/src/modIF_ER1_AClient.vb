@@ -16,6 +16,7 @@ Module modIF_ER1_AClient
     Dim boolMoveComplete As Boolean = False
     Public strMoveResponse As String = ""
     Dim boolErrorDetected As Boolean = False
+    Dim boolLoginInProgress As Boolean = False
 
 
     ' -----------------------------------------------------------------------------------------
@@ -74,9 +75,9 @@ Module modIF_ER1_AClient
 
                 'If the response is bad or no response, then reconnect.  There seems to be a memory leak 
                 'at the robot and it slowly looses ability to communicate so reconecting helps.
-                If Not boolBotConnected Or InStr(strReturnVariable, "login") Then
+                If (Not boolBotConnected Or InStr(strReturnVariable, "login")) And Not boolLoginInProgress Then
                     ' A reply containing "login" means the robot dropped the session, so the login
-                    ' and setup sequence is run again.
+                    ' and setup sequence is run again, but not from within that sequence itself.
                     ftnLogin()
                 End If
 
@@ -107,6 +108,8 @@ Module modIF_ER1_AClient
         ' whenever boolBotConnected is False, so the login command would never be sent and the two
         ' routines would call each other without end.
         boolBotConnected = True
+        ' The login and setup commands below start no further login (see ftnER1_Communicate).
+        boolLoginInProgress = True
 
         ' Attempt initial logon
         Dim strReturnVariable As String = ftnER1_Communicate("Login " & strPassword, "OK", 1000)
@@ -153,6 +156,7 @@ Module modIF_ER1_AClient
 
         End If
 
+        boolLoginInProgress = False
         Return strReturnVariable
 
     End Function
@@ -368,12 +372,13 @@ Module modIF_ER1_AClient
 
         strReturnVariable = strER1ReceiveMessage
 
+        ' Cleared after reading so the same text is not returned by the next call, and before the
+        ' signal, so text the released socket thread stores next is kept.
+        strER1ReceiveMessage = ""
+
         'Signal that the data has been read, so that the 
         'socket handling thread will know when ready to send more data in
         evntER1ClientDataPassed.Set()
-
-        ' Cleared after reading so the same text is not returned by the next call.
-        strER1ReceiveMessage = ""
 
         ' Look for end ("done") of drive command - use this to check for status flags
         If InStr(strReturnVariable, " done") Then
@@ -622,9 +627,12 @@ Module modIF_ER1_AClient
                     Dim client As Socket = state.workSocket
                     ' Read data from the remote device.
                     Dim bytesRead As Integer = client.EndReceive(ar)
-                    ' The hand-off string is rebuilt on every callback, so text not yet taken by
-                    ' ftnGetER1Response is replaced.
-                    strER1ReceiveMessage = ""
+                    ' No bytes: the robot has closed the connection, so the send loop in subMain
+                    ' ends and reconnects, and the receive is not armed again.
+                    If bytesRead = 0 Then boolErrorDetected = True
+                    ' A whole reply not yet taken by ftnGetER1Response is replaced; a piece without
+                    ' a carriage return stays, and this read is added to it.
+                    If InStr(strER1ReceiveMessage, vbCr) Then strER1ReceiveMessage = ""
 
                     If Connected And Not boolErrorDetected And bytesRead > 0 And Not boolShutDown And Not (client Is Nothing) Then
 

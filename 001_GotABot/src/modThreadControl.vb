@@ -169,6 +169,9 @@ Module modThreadControl
             GotABotClass.subUpdateAllText(tbpBotPose)
             subDoEventsIfMainThread()
         End If
+        ' Cleared right after its own check: a command that the pumping below runs for interface 1
+        ' then counts for the next check.
+        boolAPIActivity1 = False
 
         If modIF_Api2_Server.classAPI2Server.Connected And boolAPIActivity2 = False Then
             intCompassUncertainty = 7777
@@ -178,9 +181,8 @@ Module modThreadControl
             subDoEventsIfMainThread()
         End If
 
-        ' Cleared after the checks, so the next check reports a timeout only if no command arrived
+        ' Cleared after its check, so the next check reports a timeout only if no command arrived
         ' in between.
-        boolAPIActivity1 = False
         boolAPIActivity2 = False
 
     End Sub

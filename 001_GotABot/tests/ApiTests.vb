@@ -16,6 +16,12 @@ Public Class ApiTests
     ''' <summary>Lines the robot received, and the values it answers "input analog N" with.</summary>
     Private Shared ReadOnly lstRobotLines As New List(Of String)
     Private Shared ReadOnly intAnalog(15) As Integer
+    ''' <summary>The robot's present connection and how many it accepted; when boolSplitReplies, each
+    ''' reply comes in two writes, the line end 20 ms after the text; strRobotReply answers every line.</summary>
+    Private Shared tcpRobotNow As TcpClient
+    Private Shared intRobotConnections As Integer = 0
+    Private Shared boolSplitReplies As Boolean = False
+    Private Shared strRobotReply As String = Nothing
 
     Public Sub New()
         subOpenShippedMap()
@@ -37,6 +43,9 @@ Public Class ApiTests
         lsnRobot.Start()
         Do
             Dim tcpRobot As TcpClient = lsnRobot.AcceptTcpClient()
+            tcpRobot.NoDelay = True
+            tcpRobotNow = tcpRobot
+            intRobotConnections += 1
             Dim rdr As New StreamReader(tcpRobot.GetStream(), Encoding.ASCII)
             Dim wrt As New StreamWriter(tcpRobot.GetStream(), Encoding.ASCII) With {.AutoFlush = True, .NewLine = vbCrLf}
             Try
@@ -46,14 +55,23 @@ Public Class ApiTests
                     If strLine.Trim() = "" Then Continue Do   ' blank lines get no reply, as at the control center
                     SyncLock lstRobotLines : lstRobotLines.Add(strLine) : End SyncLock
                     Dim strWords() As String = strLine.Split(" "c)
-                    If strWords.Length = 3 AndAlso strWords(0) = "input" AndAlso strWords(1) = "analog" Then
-                        wrt.WriteLine("OK " & intAnalog(CInt(strWords(2))))
+                    Dim strReply As String = "OK"
+                    If strRobotReply IsNot Nothing Then
+                        strReply = strRobotReply
+                    ElseIf strWords.Length = 3 AndAlso strWords(0) = "input" AndAlso strWords(1) = "analog" Then
+                        strReply = "OK " & intAnalog(CInt(strWords(2)))
+                    End If
+                    If boolSplitReplies Then
+                        wrt.Write(strReply)
+                        Thread.Sleep(20)
+                        wrt.Write(vbCrLf)
                     Else
-                        wrt.WriteLine("OK")
+                        wrt.WriteLine(strReply)
                     End If
                 Loop
             Catch ex As IOException
             End Try
+            tcpRobot.Close()
         Loop
     End Sub
 
@@ -279,6 +297,65 @@ Public Class ApiTests
             Assert.EndsWith("OK >", ftnSend(tcpClient, "get path 180 45"))
             Assert.Equal("POSE = 0 0 0 0 0 0" & vbCrLf & "OK >", ftnSend(tcpClient, "get pose"))
         End Using
+    End Sub
+
+    ''' <summary>A client that connects and waits gets nothing until it sends a command.</summary>
+    <Fact>
+    Public Sub NoReplyBeforeTheFirstCommand()
+        Using tcpClient As TcpClient = ftnConnect()
+            Thread.Sleep(600)
+            Assert.Equal(0, tcpClient.Available)
+            Assert.StartsWith("LOGIN ACCEPTED", ftnSend(tcpClient, "login " & strPassword))
+        End Using
+    End Sub
+
+    ''' <summary>The odometry reading splits "OK X Y" on spaces, as it comes from the ER1.</summary>
+    <Fact>
+    Public Sub PositionOfTheVisionBotIsOkXY()
+        tbpBotPose = ftnPose(60, 45, 0)
+        boolRoboRealmBotSelected = True
+        Try
+            Assert.Equal("OK 60 45", modIF_BotTop.ftnSendCommand("position"))
+        Finally
+            boolRoboRealmBotSelected = False
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RobotReplySplitOverTwoReadsIsReadWhole()
+        intAnalog(4) = 1234
+        boolSplitReplies = True
+        Try
+            modIF_BotTop.ftnSendCommand("input analog 4")
+            Assert.Equal(1234, intAnalogReading)
+        Finally
+            boolSplitReplies = False
+        End Try
+    End Sub
+
+    ''' <summary>The robot closes the link: the client connects again by itself.</summary>
+    <Fact>
+    Public Sub RobotLinkReconnectsAfterTheRobotClosesIt()
+        Dim intBefore As Integer = intRobotConnections
+        tcpRobotNow.Client.Shutdown(SocketShutdown.Both)
+        Dim dtEnd As DateTime = Now.AddSeconds(10)
+        Do Until (intRobotConnections > intBefore And modIF_ER1_AClient.classER1Client.Connected) Or Now > dtEnd : Thread.Sleep(50) : Loop
+        Assert.True(intRobotConnections > intBefore And modIF_ER1_AClient.classER1Client.Connected)
+    End Sub
+
+    ''' <summary>A refused login (wrong password) ends, and leaves the robot marked not logged in.</summary>
+    <Fact>
+    Public Sub RefusedRobotLoginEnds()
+        strRobotReply = "Error: Login failed, please login"
+        Try
+            Dim thdLogin As New Thread(Sub() modIF_ER1_AClient.ftnLogin()) With {.IsBackground = True}
+            thdLogin.Start()
+            Assert.True(thdLogin.Join(10000), "the login did not end")
+            Assert.False(boolBotConnected)
+        Finally
+            strRobotReply = Nothing
+            modIF_ER1_AClient.ftnLogin()
+        End Try
     End Sub
 
     <Fact>
