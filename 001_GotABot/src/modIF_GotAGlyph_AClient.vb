@@ -61,7 +61,7 @@ Module modIF_GotAGlyph_AClient
         Do
             ftnWaitForExpectedResponseGotAGlyph &= ftnGetTextGotAGlyph(150)
         Loop Until Now > dateCurrentTime Or InStr(ftnWaitForExpectedResponseGotAGlyph, strTextToWaitFor) <> 0 Or boolStop Or boolShutDown
-        If InStr(strGotAGlyphReceiveMessage, "OK") <> 0 Then
+        If InStr(ftnWaitForExpectedResponseGotAGlyph, "OK") <> 0 Then
             intNoResponseCounter = 0
         Else
             intNoResponseCounter += 1
@@ -189,6 +189,8 @@ Module modIF_GotAGlyph_AClient
                     If Not client Is Nothing Then
                         If client.Connected And Not boolShutDown Then
                             client.EndConnect(ar)
+                            ' Set before the signal, since subMain reads it as soon as it wakes.
+                            Connected = True
                             evntConnectDone.Set()
                         End If
                         Connected = client.Connected
@@ -222,9 +224,11 @@ Module modIF_GotAGlyph_AClient
                     Dim socketReadSocketState As typeSocketClass = ar.AsyncState
                     Dim client As Socket = socketReadSocketState.workSocket
                     intNumberOfReceivedBytes = client.EndReceive(ar)
-                    ' Every callback restarts the shared reply, so only text from this read is
-                    ' offered to the reader.
-                    strGotAGlyphReceiveMessage = ""
+                    ' No bytes: GotAGlyph closed the link, so the send loop leaves and reconnects.
+                    If intNumberOfReceivedBytes = 0 Then boolErrorDetected = True
+                    ' A reply signalled earlier but not taken by the reader is dropped, so it is not
+                    ' offered again; the first part of a reply split over reads is kept.
+                    If evntGotAGlyphDataReceived.WaitOne(0) Then strGotAGlyphReceiveMessage = ""
                     If Connected And Not boolErrorDetected And intNumberOfReceivedBytes > 0 And Not boolShutDown And Not client Is Nothing Then
                         ' A chunk is appended only while the builder holds fewer characters than
                         ' UBound of the buffer (4095) minus the chunk size; for a 100-byte chunk,
@@ -281,6 +285,7 @@ Module modIF_GotAGlyph_AClient
                 'Called when send is complete
                 If Connected And Not boolErrorDetected And Not boolShutDown And Not ar Is Nothing Then
                     Dim client As Socket = ar.AsyncState
+                    client.EndSend(ar)
                     evntGotAGlyphDataSent.Set()
                 End If
             Catch ex As Exception

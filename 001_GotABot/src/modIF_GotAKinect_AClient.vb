@@ -88,6 +88,9 @@ Module modIF_GotAKinect_AClient
         evntGotAKinectDataReceived.Reset()
         ftnWaitForExpectedResponseGotAKinect = strGotAKinectReceiveMessage
         strGotAKinectReceiveMessage = ""
+        ' A missing reply counts; after more than two in a row MainGotAKinect rebuilds the link.
+        If ftnWaitForExpectedResponseGotAKinect = "" Then intNoResponseCounter += 1 Else intNoResponseCounter = 0
+        If intNoResponseCounter > 2 Then boolErrorDetected = True
 
         ' Releases the receive callback, which is blocked until the reader has taken the message.
         evntGotAKinectClientDataPassed.Set()
@@ -353,6 +356,7 @@ Module modIF_GotAKinect_AClient
                     ' went missing.
                     If boolErrorDetected Or intNoResponseCounter > 2 Then
                         Connected = False 'stop receiving thread and start over!
+                        intNoResponseCounter = 0
                         If (client IsNot Nothing) Then
                             If client.Connected Then
                                 Connected = False
@@ -564,6 +568,7 @@ Module modIF_GotAKinect_AClient
 
                 'Retrieve the socket from the state object.
                 Dim GotAKinectClient As Socket = CType(ar.AsyncState, Socket)
+                GotAKinectClient.EndSend(ar)
 
                 evntGotAKinectDataSent.Set()
 

@@ -46,7 +46,7 @@ Module modIF_RoboRealm_AClient
                 ' Long moves use (d - 1.4 * accelDistance) / v + accelTime seconds; with d = 100,
                 ' 1.4 * accelDistance = 14, v = 20 and accelTime = 0.5, this is 4.8 s, so sngTime
                 ' = 4800 ms.
-                sngTime = ((Math.Abs(sngDistance) - 1.4 * ftnCmToMapUnits(sngBotLinearAccelerationDistance)) / ftnCmToMapUnits(sngBotLinearVelocity) + _
+                sngTime = ((Math.Abs(sngDistance) - 1.4 * sngBotLinearAccelerationDistance) / ftnCmToMapUnits(sngBotLinearVelocity) + _
                     sngBotLinearAccelerationTime) * 1000
             End If
         ElseIf strTypeOfMove = "Turn" Then
@@ -366,7 +366,7 @@ Module modIF_RoboRealm_AClient
             'disconnect from RoboRealm
             Try
                 If Not client Is Nothing Then
-                    client.Shutdown(SocketShutdown.Both)
+                    If client.Connected Then client.Shutdown(SocketShutdown.Both)
                     If client.Connected Then
                         Sleep(500)
                         client.Disconnect(Not boolShutDown)
@@ -444,6 +444,8 @@ Module modIF_RoboRealm_AClient
                     client.SendTimeout = 5000
                     ' Read data from the socket.
                     bytesRead = client.EndReceive(ar)
+                    ' No bytes: RoboRealm closed the link, so MainRoboRealm drops it and reconnects.
+                    If bytesRead = 0 Then boolErrorDetected = True
                     If Not boolErrorDetected And bytesRead > 0 And Not boolShutDown Then
                         'add data to the buffer and check for end of data flag
                         ' There might be more data, so store the data received so far.
@@ -507,6 +509,7 @@ Module modIF_RoboRealm_AClient
 
                 ' Retrieve the socket from the state object.
                 Dim client As Socket = CType(ar.AsyncState, Socket)
+                client.EndSend(ar)
                 evntRoboRealmDataSent.Set()
 
             Catch ex As Exception

@@ -1,9 +1,10 @@
 Module modImageRecognition
     ''' <summary>
     ''' Holds "object ..." text lines; 24 is only the initial capacity, and the queue grows as
-    ''' needed.
+    ''' needed. The polling thread enqueues while the main thread dequeues and clears, so each
+    ''' call is locked.
     ''' </summary>
-    Public RecognizedImagesQueue As New Queue(24)
+    Public RecognizedImagesQueue As Queue = Queue.Synchronized(New Queue(24))
 
     Public Sub subStartImageRecognition()
         'get ready for image recognition

@@ -62,9 +62,10 @@ Module modLocalRccClient
             '(if the response contains login)
             'if we are not logged in
             'log in
-            If (boolLRccLoggedIn = False) Or InStr(ftnLRCC_Communicate, "login") <> 0 Then
+            If ((boolLRccLoggedIn = False) Or InStr(ftnLRCC_Communicate, "login") <> 0) And InStr(strCommand, "Login ") <> 1 Then
                 ' A reply containing "login" means the server no longer sees this client as logged
-                ' in.
+                ' in. The login command itself is not followed by another login; ftnLogin reads
+                ' its reply.
                 Call ftnLogin()
             End If
 
@@ -84,7 +85,8 @@ Module modLocalRccClient
         'login to the server
         boolLRccLoggedIn = True
         ' boolLRccLoggedIn was set True just above so this nested call to ftnLRCC_Communicate does
-        ' not call ftnLogin again before the login reply is read.
+        ' not call ftnLogin again before the login reply is read; after it, the login command is
+        ' not followed by another login, so a refused password ends here.
         ftnLogin = ftnLRCC_Communicate("Login " & strPassword, cstrLRCCLoginResponse, cintTimeOut)
 
         'check to see if we are logged in
@@ -351,6 +353,8 @@ Module modLocalRccClient
                         If client.Connected And (boolShutDown = False) Then
                             'complete connection
                             client.EndConnect(ar)
+                            ' Set before the signal, since subMain reads it as soon as it wakes.
+                            Connected = True
                             'set flag to signal connect
                             evntConnectDone.Set()
                         End If
@@ -417,6 +421,8 @@ Module modLocalRccClient
 
                     'Read data from the remote device.
                     dataRead = socketClient.EndReceive(ar)
+                    ' No bytes: the server closed the link, so subMain drops it and reconnects.
+                    If dataRead = 0 Then boolErrorDetected = True
 
                     If (Connected = True) And (boolErrorDetected = False) And (dataRead > 0) And (boolShutDown = False) And (socketClient IsNot Nothing) Then
 
@@ -432,6 +438,7 @@ Module modLocalRccClient
 
                             If strLocalRccReceiveMessage.Length + dataRead < UBound(state.byteReceiveBuffer) Then
                                 strLocalRccReceiveMessage = strLocalRccReceiveMessage & state.sbReceivedData.ToString
+                                state.sbReceivedData.Clear()
                             End If
                         End If
 
@@ -516,6 +523,7 @@ Module modLocalRccClient
 
                     'retrieve the socket from the state object
                     Dim socketClient As Socket = CType(ar.AsyncState, Socket)
+                    socketClient.EndSend(ar) 'a failed send throws here
 
                     evntLocalRccDataSent.Set() 'signal that data has been sent
 
