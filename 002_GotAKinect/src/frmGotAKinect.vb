@@ -92,11 +92,11 @@ Public Class frmGotAKinect
     ''' </summary>
     Public Sub subWait(ByVal intMillseconds As Integer)
         'This code removes the lockup on loading..
-        Dim dateStart As Date = Now.AddMilliseconds(intMillseconds)
+        Dim dateEnd As Date = Now.AddMilliseconds(intMillseconds)
         Do
             Threading.Thread.Sleep(15)
             subDoEvents()
-        Loop Until (Now() > dateStart) Or (boolShutDown = True)
+        Loop Until (Now() > dateEnd) Or (boolShutDown = True)
     End Sub
 
     Public Sub subDoEvents()
@@ -119,9 +119,9 @@ Public Class frmGotAKinect
     Sub Start_Threads()
         classNewAPIServer = New classAPIServer
         '--------------------------------------------------------
-        Dim tDoEvents As New Thread(AddressOf classAPIServer.subMain)
-        tDoEvents.IsBackground = True
-        tDoEvents.Start()
+        Dim tAPIServer As New Thread(AddressOf classAPIServer.subMain)
+        tAPIServer.IsBackground = True
+        tAPIServer.Start()
     End Sub
 
     Private Sub timerWatchDog_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timerWatchDog.Tick

@@ -35,8 +35,7 @@ Module modApiIF
         '
         ' Collect all of the various command versions current incoming characters.
         '
-        Dim strTempAPIMessage As String = strAPIMessage
-        Dim words() As String = strTempAPIMessage.Split(New Char() {" "c})
+        Dim words() As String = strAPIMessage.Split(New Char() {" "c})
         Dim i As Short      ' used for throw away loops, use them only once !
         Dim z As Integer
         Dim n As Short
@@ -435,7 +434,7 @@ Module modApiIF
                     ' same data line, save in strAPIMessage and update this API before returning response.
                     ' With the socket current information from any
                     ' Examine the data to see if it includes a <cr> and <lf>.
-                    ' Atscan code 13 = carriage return \r, code 10 is line feed true return \n.
+                    ' ASCII code 13 = carriage return \r, code 10 is line feed true return \n.
                     '
                     If dataPort.IndexOf(System.Convert.ToChar(13) & System.Convert.ToChar(10)) > -1 Then
                         boolAPIActivity1 = True

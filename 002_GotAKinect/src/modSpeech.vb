@@ -446,9 +446,7 @@ Module modSpeech
     End Function
 
     Public Sub subRemoveNumberFrom_strVoiceCommand(ByVal intDigitsToRemove As Int32)
-        Dim intLengthOfString As Int32
-        intLengthOfString = strVoiceCommand.Length
-        strVoiceCommand = strVoiceCommand.Remove(intLengthOfString - intDigitsToRemove)
+        strVoiceCommand = strVoiceCommand.Remove(strVoiceCommand.Length - intDigitsToRemove)
     End Sub
 
     ''' <summary>
