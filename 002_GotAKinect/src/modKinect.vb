@@ -330,7 +330,7 @@ Module modKinect
 
             Dim bmpColorFrame As Bitmap
             Dim sngTiltOffsetDegrees As Integer
-            Dim intColorFrameNumber As Integer = 0
+            Dim intFaceIndex As Integer = 0
             bmpColorFrame = ftnImageFrameToBmp(frmColorFrame)
             e.OpenColorImageFrame.Dispose()
 
@@ -352,11 +352,11 @@ Module modKinect
                     Faces = haar.Detect(Convertedimage, 1.2, 4, CvEnum.HAAR_DETECTION_TYPE.DO_CANNY_PRUNING, New Size(20, 20))
                     If Not Faces Is Nothing Then
                         For Each F In Faces
-                            tfcFaceCoordinate(intColorFrameNumber).X = CShort(F.rect.X + F.rect.Width / 2)
-                            tfcFaceCoordinate(intColorFrameNumber).Y = CShort(F.rect.Y + F.rect.Height / 2)
+                            tfcFaceCoordinate(intFaceIndex).X = CShort(F.rect.X + F.rect.Width / 2)
+                            tfcFaceCoordinate(intFaceIndex).Y = CShort(F.rect.Y + F.rect.Height / 2)
                             ' The index stops at the last slot, so faces beyond the array's
                             ' capacity keep overwriting that slot.
-                            If intColorFrameNumber < UBound(tfcFaceCoordinate, 1) Then intColorFrameNumber += 1
+                            If intFaceIndex < UBound(tfcFaceCoordinate, 1) Then intFaceIndex += 1
                             imgFrame.Draw(F.rect, New Bgr(Color.Green), 3)
                         Next
                     End If
@@ -374,17 +374,15 @@ Module modKinect
             ' Slot 0 now holds the winner, so the second call below returns the same coordinates.
             tfcFaceCenter = ftnFaceClosestToCenter()
             ' tilt the Kinect until the face is vertically centered
-            Dim tfcFaceClosest As typeFaceCoordinate
-            tfcFaceClosest = ftnFaceClosestToCenter()
-            strFaceLocationX = tfcFaceClosest.X
+            strFaceLocationX = ftnFaceClosestToCenter().X
             ' Tilt step from the face's height. Example: face at Y=120 gives -42*(-120)/480 =
             ' 10.5, stored as 10 in the Integer. Face at Y=400 gives -14. A face above the centre
             ' tilts up and one below tilts down.
-            sngTiltOffsetDegrees = -42 * (tfcFaceCenter.Y - 240) / 480
+            sngTiltOffsetDegrees = -42 * (tfcFaceCenter.Y - 240) / intColorVerticalResolution
 
             ' The counter is above zero only after at least one face was stored in this pass. With
             ' no face found, the centre fallback gives an offset of 0 anyway.
-            If intColorFrameNumber > 0 Then
+            If intFaceIndex > 0 Then
                 ' Dead band: the offset only passes 5 when the face is about 63 or more rows from
                 ' row 240. This keeps the motor from hunting around the centre.
                 If Math.Abs(sngTiltOffsetDegrees) > 5 Then
@@ -455,7 +453,7 @@ Module modKinect
 
         For intA = 0 To UBound(tfcFaceCoordinate, 1)
             ' get the horizontal distance from center of frame to X
-            intDeltas(intA) = Math.Abs(320 - tfcFaceCoordinate(intA).X)
+            intDeltas(intA) = Math.Abs(intCenterX - tfcFaceCoordinate(intA).X)
         Next
 
         ' find the lowest delta and save those coordinates, then return them
@@ -471,8 +469,8 @@ Module modKinect
         If tfcFaceCoordinate(0).X Then
             ftnFaceClosestToCenter = tfcFaceCoordinate(0)
         Else
-            ftnFaceClosestToCenter.X = 320
-            ftnFaceClosestToCenter.Y = 240
+            ftnFaceClosestToCenter.X = intCenterX
+            ftnFaceClosestToCenter.Y = intCenterY
         End If
 
     End Function
