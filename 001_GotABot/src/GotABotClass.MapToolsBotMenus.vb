@@ -7,7 +7,7 @@ Imports System.Net.Sockets
 
 Partial Public Class GotABotClass
     Inherits System.Windows.Forms.Form
-#Region " Windows Form Designer generated code "
+#Region " Map, View, Tools and Bot menu handlers "
 
     ''' <summary>
     ''' Any failure on a line is skipped and the next line runs. On the first call imgMap and bmpMap
