@@ -131,14 +131,14 @@ Partial Public Class GotABotClass
         ' Wheel events go to the focused control, so the map takes focus here for myMap_MouseWheel
         ' to fire.
         myMap.Select()
-        strStatusMouseCoordinates = CStr(tmcNewLocation.X.ToString("0000") & ", " & tmcNewLocation.Y.ToString("0000"))
+        strStatusMouseCoordinates = tmcNewLocation.X.ToString("0000") & ", " & tmcNewLocation.Y.ToString("0000")
 
         If boolSlam Then
             ' The status shows the cell of the active map, either the SLAM raw map or the
             ' navigation map, next to the path value for that cell.
-            strStatusMapContents = CStr(byteSlamRawMapArray(tmcNewLocation.X, tmcNewLocation.Y).ToString & ", " & intPathArray(tmcNewLocation.X, tmcNewLocation.Y))
+            strStatusMapContents = byteSlamRawMapArray(tmcNewLocation.X, tmcNewLocation.Y).ToString & ", " & intPathArray(tmcNewLocation.X, tmcNewLocation.Y)
         Else
-            strStatusMapContents = CStr(byteNavigationMap(tmcNewLocation.X, tmcNewLocation.Y).ToString & ", " & intPathArray(tmcNewLocation.X, tmcNewLocation.Y))
+            strStatusMapContents = byteNavigationMap(tmcNewLocation.X, tmcNewLocation.Y).ToString & ", " & intPathArray(tmcNewLocation.X, tmcNewLocation.Y)
         End If
         ' A drag ends once the left button is no longer held, even if the release happened off the
         ' map.
@@ -194,10 +194,7 @@ Partial Public Class GotABotClass
         End If
     End Sub
 
-    ''' <summary>
-    ''' Despite its name, this handles Activated and runs on every activation.
-    ''' </summary>
-    Public Sub myMap_DragOver(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
+    Public Sub me_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         subWait(100)
         subDrawBot(tbpBotPose)
         System.GC.Collect()

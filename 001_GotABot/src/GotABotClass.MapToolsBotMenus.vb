@@ -433,13 +433,12 @@ Partial Public Class GotABotClass
         End If
 
 
-        mnuBotIP.Text = "Bot IP Address            (" & CStr(ipRobot_IPAddress.ToString()) & ")"
+        mnuBotIP.Text = "Bot IP Address            (" & ipRobot_IPAddress.ToString() & ")"
         mnuBotPort.Text = "Bot Port                      (" & intRobot_Port & ")"
 
-        ' Fix truncates toward zero, so -2.7 is shown as -2.
-        mnuBotPose.Text = "Bot Pose                      (" & CInt(Fix(tbpBotPose.Location.X)) & ", " & CInt(Fix(tbpBotPose.Location.Y)) & "    " & CInt(Fix(tbpBotPose.Orientation)) & ")"
+        mnuBotPose.Text = "Bot Pose                      (" & tbpBotPose.Location.X & ", " & tbpBotPose.Location.Y & "    " & tbpBotPose.Orientation & ")"
         mnuBotDiameter.Text = "Bot Diameter                (" & CStr(sngBotDiameter) & ")"
-        mnuCameraResolution.Text = "Camera Resolution       (" & CInt(Fix(ticCameraResolution.X)) & ", " & CInt(Fix(ticCameraResolution.Y)) & ")"
+        mnuCameraResolution.Text = "Camera Resolution       (" & ticCameraResolution.X & ", " & ticCameraResolution.Y & ")"
         mnuCameraFOV.Text = "Camera FOV                 (" & CStr(sngCameraFOV) & ")"
         mnuCameraOffset.Text = "Camera Offset              (" & CStr(sngCameraOffset) & ")"
         mnuMovementAccuracy.Text = "Movement Accuracy     (" & CStr(sngBotMovementAccuracy) & ")"
@@ -538,12 +537,12 @@ Partial Public Class GotABotClass
 
         ' NumericUpDown.Value throws when a value falls outside the control's Minimum or Maximum.
         ' On Error Resume Next then skips that line, and the field keeps its previous value.
-        frmPose.updnLocationX.Value = CInt(Fix(tbpBotPose.Location.X))
-        frmPose.updnLocationY.Value = CInt(Fix(tbpBotPose.Location.Y))
-        frmPose.updnUncertaintyX.Value = CInt(Fix(tbpBotPose.LocationUncertainty.X))
-        frmPose.updnUncertaintyY.Value = CInt(Fix(tbpBotPose.LocationUncertainty.Y))
-        frmPose.updnOrientation.Value = CInt(Fix(tbpBotPose.Orientation))
-        frmPose.updnOrientationUncertainty.Value = CInt(Fix(tbpBotPose.OrientationUncertainty))
+        frmPose.updnLocationX.Value = tbpBotPose.Location.X
+        frmPose.updnLocationY.Value = tbpBotPose.Location.Y
+        frmPose.updnUncertaintyX.Value = tbpBotPose.LocationUncertainty.X
+        frmPose.updnUncertaintyY.Value = tbpBotPose.LocationUncertainty.Y
+        frmPose.updnOrientation.Value = tbpBotPose.Orientation
+        frmPose.updnOrientationUncertainty.Value = tbpBotPose.OrientationUncertainty
 
 
         frmPose.Visible = True

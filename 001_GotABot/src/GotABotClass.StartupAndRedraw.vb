@@ -69,7 +69,7 @@ Partial Public Class GotABotClass
         Dim X As Integer
 
         For X = 0 To UBound(trfRangeFinders)
-            trfRangeFinders(X).sngMaxRange = 80
+            trfRangeFinders(X).sngMaxRange = constIR_MaxRange
 
         Next
 
@@ -358,7 +358,7 @@ Partial Public Class GotABotClass
         ' Every padding run is longer than the gap to the next column, so even an empty field
         ' reaches it and Remove never gets a negative count. For example, "Waiting for command "
         ' (20 chars) plus 45 spaces is 65 chars, which is cut to 40.
-        Dim intEnsureCapacity As Int16 = sbTemp.EnsureCapacity(191)
+        sbTemp.EnsureCapacity(191)
 
         sbTemp.Append("                                             ")
         sbTemp.Remove(40, sbTemp.Length - 40)

@@ -110,8 +110,8 @@ Public Class frmDebug
         ' Six blank lines separate one driving sequence from the next in the file.
         strMessage = vbCrLf & vbCrLf & vbCrLf & vbCrLf & vbCrLf & vbCrLf &
                         "===========  " & CStr(intDrivingSequenceNumber) & " - " & Now() & "  =================================================" & vbCrLf & vbCrLf &
-                        "Bot Pose = " & CStr(CInt(tbpBotPose.Location.X)) & " " & CStr(CInt(tbpBotPose.Location.Y)) & "  +/- " & CStr(CInt(tbpBotPose.LocationUncertainty.X)) & " " & CStr(CInt(tbpBotPose.LocationUncertainty.Y)) &
-                        "      at " & CStr(CInt(Int(tbpBotPose.Orientation))) & "  +/- " & CStr(CInt(Int(tbpBotPose.OrientationUncertainty))) & " degrees" & vbCrLf & vbCrLf
+                        "Bot Pose = " & CStr(tbpBotPose.Location.X) & " " & CStr(tbpBotPose.Location.Y) & "  +/- " & CStr(tbpBotPose.LocationUncertainty.X) & " " & CStr(tbpBotPose.LocationUncertainty.Y) &
+                        "      at " & CStr(tbpBotPose.Orientation) & "  +/- " & CStr(tbpBotPose.OrientationUncertainty) & " degrees" & vbCrLf & vbCrLf
         ' Turns are logged through ftnConvertTo180 and in degrees. Forward moves are logged with
         ' strUnits.
         If strTypeOfMove = "Turn" Then
@@ -136,7 +136,7 @@ Public Class frmDebug
         ' again if the write fails.
         strToWrite = strCouldntWrite & strToWrite
         strCouldntWrite = ""
-        My.Computer.FileSystem.WriteAllText("GotABot_Log.txt", CStr(strToWrite & vbCrLf), True)
+        My.Computer.FileSystem.WriteAllText("GotABot_Log.txt", strToWrite & vbCrLf, True)
         Application.DoEvents()
         Exit Sub
 
@@ -167,11 +167,10 @@ Error_Log:
             strtext = strtext.Replace(vbCrLf, "")
         End If
 
-        Dim Start, Endd, InitialEnd As Integer
+        Dim Start, Endd As Integer
 
         rrtxtDebugLog.AppendText(strtext)
         Endd = rrtxtDebugLog.TextLength
-        InitialEnd = rrtxtDebugLog.Text.LastIndexOf(rrtxtDebugLog.Text)
         ' Start is where the newly appended text begins. Find selects that text so that
         ' SelectionColor colours only this entry.
         Start = rrtxtDebugLog.TextLength - strtext.Length
@@ -220,7 +219,7 @@ Error_Log:
         Call subWriteLogs(Color.Black, "    ")
         Call subWriteLogs(Color.Black, "    ")
         Call subWriteLogs(Color.Black, CStr(Now) & "  : " & CStr(intDrivingSequenceNumber) & "    -----------------------------  Finished Driving.  ------------------------- ")
-        Call subWriteLogs(Color.Black, "                          Elapsed Time = " & CStr(Now.Subtract(timeDrivingStarted).ToString) & "    // Collisions = " & intCollisions)
+        Call subWriteLogs(Color.Black, "                          Elapsed Time = " & Now.Subtract(timeDrivingStarted).ToString & "    // Collisions = " & intCollisions)
         Call subWriteLogs(Color.Black, "    ")
         Call subWriteLogs(Color.Black, "    ")
         Call subWriteLogs(Color.Black, "  ===============================================================================================  ")
@@ -383,7 +382,7 @@ Error_Log:
             Exit Sub
 
         End If
-        subWriteLogs(Color.Green, " ****** " & strIdentify & " = " & CStr(CInt(tbpWritePose.Location.X)) & ", " & CStr(CInt(tbpWritePose.Location.Y)) & " +/- " & CStr(CInt(tbpWritePose.LocationUncertainty.X)) & ", " & CStr(CInt(tbpWritePose.LocationUncertainty.Y)) & " at " & CStr(CInt(tbpWritePose.Orientation)) & " +/- " & CStr(CInt(tbpWritePose.OrientationUncertainty)) & " degrees")
+        subWriteLogs(Color.Green, " ****** " & strIdentify & " = " & CStr(tbpWritePose.Location.X) & ", " & CStr(tbpWritePose.Location.Y) & " +/- " & CStr(tbpWritePose.LocationUncertainty.X) & ", " & CStr(tbpWritePose.LocationUncertainty.Y) & " at " & CStr(tbpWritePose.Orientation) & " +/- " & CStr(tbpWritePose.OrientationUncertainty) & " degrees")
 
     End Sub
 

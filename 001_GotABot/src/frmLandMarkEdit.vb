@@ -285,11 +285,11 @@ Public Class frmLandMarkEdit
             ' Val takes the numeric prefix and CInt rounds half to even, so "12.5" becomes 12 and
             ' "13.5" becomes 14. A result outside the control's 0 to 1000 range makes the Value
             ' assignment raise, and On Error Resume Next then carries on with the old Value.
-            UpDnLocX.Value = CInt(Int(CInt(Val(UpDnLocX.Text))))
+            UpDnLocX.Value = CInt(Val(UpDnLocX.Text))
             subCheckMapArrayLimits(UpDnLocX.Value, UpDnLocY.Value)
             ' The landmark entry is updated as soon as the field changes, not only when OK is
             ' clicked.
-            tlmLandMarkArray(CInt(UpDnLM.Value)).LandMarkLocation.X = CLng(UpDnLocX.Value)
+            tlmLandMarkArray(CInt(UpDnLM.Value)).LandMarkLocation.X = CShort(UpDnLocX.Value)
             boolSettingsChanged = True
             boolValidtyRegionFocused = False
             ' These two public flags record which group is being edited. Selecting another
@@ -302,9 +302,9 @@ Public Class frmLandMarkEdit
     Private Sub UpDnLocX_MouseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnLocX.MouseUp
         On Error Resume Next
         If ftnCheckText(UpDnLocX.Text) Then
-            UpDnLocX.Value = CInt(Int(CInt(Val(UpDnLocX.Text))))
+            UpDnLocX.Value = CInt(Val(UpDnLocX.Text))
             subCheckMapArrayLimits(UpDnLocX.Value, UpDnLocY.Value)
-            tlmLandMarkArray(CInt(UpDnLM.Value)).LandMarkLocation.X = CLng(UpDnLocX.Value)
+            tlmLandMarkArray(CInt(UpDnLM.Value)).LandMarkLocation.X = CShort(UpDnLocX.Value)
             boolSettingsChanged = True
             boolValidtyRegionFocused = False
             boolLocationFocused = True
@@ -315,9 +315,9 @@ Public Class frmLandMarkEdit
     Private Sub UpDnLocY_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnLocY.TextChanged
         On Error Resume Next
         If ftnCheckText(UpDnLocY.Text) Then
-            UpDnLocY.Value = CInt(Int(CInt(Val(UpDnLocY.Text))))
+            UpDnLocY.Value = CInt(Val(UpDnLocY.Text))
             subCheckMapArrayLimits(UpDnLocX.Value, UpDnLocY.Value)
-            tlmLandMarkArray(CInt(UpDnLM.Value)).LandMarkLocation.Y = CLng(UpDnLocY.Value)
+            tlmLandMarkArray(CInt(UpDnLM.Value)).LandMarkLocation.Y = CShort(UpDnLocY.Value)
             boolValidtyRegionFocused = False
             boolSettingsChanged = True
             boolLocationFocused = True
@@ -328,9 +328,9 @@ Public Class frmLandMarkEdit
     Private Sub UpDnLocY_MouseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnLocY.MouseUp
         On Error Resume Next
         If ftnCheckText(UpDnLocY.Text) Then
-            UpDnLocY.Value = CInt(Int(CInt(Val(UpDnLocY.Text))))
+            UpDnLocY.Value = CInt(Val(UpDnLocY.Text))
             subCheckMapArrayLimits(UpDnLocX.Value, UpDnLocY.Value)
-            tlmLandMarkArray(CInt(UpDnLM.Value)).LandMarkLocation.Y = CLng(UpDnLocY.Value)
+            tlmLandMarkArray(CInt(UpDnLM.Value)).LandMarkLocation.Y = CShort(UpDnLocY.Value)
             boolValidtyRegionFocused = False
             boolSettingsChanged = True
             boolLocationFocused = True
@@ -342,7 +342,7 @@ Public Class frmLandMarkEdit
         On Error Resume Next
         ' Checks the control's current Value, not the typed text.
         If ftnCheckText(UpDnHeight.Value) Then
-            UpDnHeight.Value = CInt(Int(CInt(Val(UpDnHeight.Text))))
+            UpDnHeight.Value = CInt(Val(UpDnHeight.Text))
             tlmLandMarkArray(CInt(UpDnLM.Value)).intLandMarkHeight = UpDnHeight.Value
             boolValidtyRegionFocused = False
             boolSettingsChanged = True
@@ -354,7 +354,7 @@ Public Class frmLandMarkEdit
     Private Sub UpDnHeight_MouseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnHeight.MouseUp
         On Error Resume Next
         If ftnCheckText(UpDnHeight.Value) Then
-            UpDnHeight.Value = CInt(Int(CInt(Val(UpDnHeight.Text))))
+            UpDnHeight.Value = CInt(Val(UpDnHeight.Text))
             tlmLandMarkArray(CInt(UpDnLM.Value)).intLandMarkHeight = UpDnHeight.Value
             boolValidtyRegionFocused = False
             boolSettingsChanged = True
@@ -366,7 +366,7 @@ Public Class frmLandMarkEdit
     Private Sub UpDnValidX_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnValidX.TextChanged
         On Error Resume Next
         If ftnCheckText(UpDnValidX.Text) Then
-            UpDnValidX.Value = CInt(Int(CInt(Val(UpDnValidX.Text))))
+            UpDnValidX.Value = CInt(Val(UpDnValidX.Text))
             subCheckMapArrayLimits(UpDnValidX.Value, UpDnValidY.Value)
             tlmLandMarkArray(CInt(UpDnLM.Value)).LandMarkValidRegion.X = CInt(UpDnValidX.Value)
             boolValidtyRegionFocused = True
@@ -379,7 +379,7 @@ Public Class frmLandMarkEdit
     Private Sub UpDnValidX_MouseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnValidX.MouseUp
         On Error Resume Next
         If ftnCheckText(UpDnValidX.Text) Then
-            UpDnValidX.Value = CInt(Int(CInt(Val(UpDnValidX.Text))))
+            UpDnValidX.Value = CInt(Val(UpDnValidX.Text))
             subCheckMapArrayLimits(UpDnValidX.Value, UpDnValidY.Value)
             tlmLandMarkArray(CInt(UpDnLM.Value)).LandMarkValidRegion.X = CInt(UpDnValidX.Value)
             boolValidtyRegionFocused = True
@@ -392,7 +392,7 @@ Public Class frmLandMarkEdit
     Private Sub UpDnValidY_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnValidY.TextChanged
         On Error Resume Next
         If ftnCheckText(UpDnValidY.Text) Then
-            UpDnValidY.Value = CInt(Int(CInt(Val(UpDnValidY.Text))))
+            UpDnValidY.Value = CInt(Val(UpDnValidY.Text))
             subCheckMapArrayLimits(UpDnValidX.Value, UpDnValidY.Value)
             tlmLandMarkArray(CInt(UpDnLM.Value)).LandMarkValidRegion.Y = CInt(UpDnValidY.Value)
             boolValidtyRegionFocused = True
@@ -405,7 +405,7 @@ Public Class frmLandMarkEdit
     Private Sub UpDnValidY_MouseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnValidY.MouseUp
         On Error Resume Next
         If ftnCheckText(UpDnValidY.Text) Then
-            UpDnValidY.Value = CInt(Int(CInt(Val(UpDnValidY.Text))))
+            UpDnValidY.Value = CInt(Val(UpDnValidY.Text))
             subCheckMapArrayLimits(UpDnValidX.Value, UpDnValidY.Value)
             tlmLandMarkArray(CInt(UpDnLM.Value)).LandMarkValidRegion.Y = CInt(UpDnValidY.Value)
             boolValidtyRegionFocused = True
@@ -418,7 +418,7 @@ Public Class frmLandMarkEdit
     Private Sub UpDnValidHeight_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnValidHeight.TextChanged
         On Error Resume Next
         If ftnCheckText(UpDnValidHeight.Text) Then
-            UpDnValidHeight.Value = CInt(Int(CInt(Val(UpDnValidHeight.Text))))
+            UpDnValidHeight.Value = CInt(Val(UpDnValidHeight.Text))
             ' The width and height are passed where the location handlers pass X and Y.
             subCheckMapArrayLimits(UpDnValidWidth.Value, UpDnValidHeight.Value)
             tlmLandMarkArray(CInt(UpDnLM.Value)).LandMarkValidRegion.Height = CInt(UpDnValidHeight.Value)
@@ -432,7 +432,7 @@ Public Class frmLandMarkEdit
     Private Sub UpDnValidHeigh_MouseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnValidHeight.MouseUp
         On Error Resume Next
         If ftnCheckText(UpDnValidHeight.Text) Then
-            UpDnValidHeight.Value = CInt(Int(CInt(Val(UpDnValidHeight.Text))))
+            UpDnValidHeight.Value = CInt(Val(UpDnValidHeight.Text))
             subCheckMapArrayLimits(UpDnValidWidth.Value, UpDnValidHeight.Value)
             tlmLandMarkArray(CInt(UpDnLM.Value)).LandMarkValidRegion.Height = CInt(UpDnValidHeight.Value)
             boolValidtyRegionFocused = True
@@ -445,7 +445,7 @@ Public Class frmLandMarkEdit
     Private Sub UpDnValidWidth_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnValidWidth.TextChanged
         On Error Resume Next
         If ftnCheckText(UpDnValidWidth.Text) Then
-            UpDnValidWidth.Value = CInt(Int(CInt(Val(UpDnValidWidth.Text))))
+            UpDnValidWidth.Value = CInt(Val(UpDnValidWidth.Text))
             subCheckMapArrayLimits(UpDnValidWidth.Value, UpDnValidHeight.Value)
             tlmLandMarkArray(CInt(UpDnLM.Value)).LandMarkValidRegion.Width = CInt(UpDnValidWidth.Value)
             boolValidtyRegionFocused = True
@@ -458,7 +458,7 @@ Public Class frmLandMarkEdit
     Private Sub UpDnValidWidth_MouseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpDnValidWidth.MouseUp
         On Error Resume Next
         If ftnCheckText(UpDnValidWidth.Text) Then
-            UpDnValidWidth.Value = CInt(Int(CInt(Val(UpDnValidWidth.Text))))
+            UpDnValidWidth.Value = CInt(Val(UpDnValidWidth.Text))
             subCheckMapArrayLimits(UpDnValidWidth.Value, UpDnValidHeight.Value)
             tlmLandMarkArray(CInt(UpDnLM.Value)).LandMarkValidRegion.Width = CInt(UpDnValidWidth.Value)
             boolValidtyRegionFocused = True
@@ -494,7 +494,7 @@ Public Class frmLandMarkEdit
         If (e.Delta <> 0) And UpDnLM.Focused Then
             If e.Delta <= 0 Then
                 If UpDnLM.Value > 0 Then UpDnLM.Value -= 1
-            ElseIf UpDnLM.Value < 127 Then
+            ElseIf UpDnLM.Value < UpDnLM.Maximum Then
                 UpDnLM.Value += 1
             End If
         End If

@@ -157,7 +157,7 @@ Public Class frmSlam
                 For Y As Integer = 0 To GotABotClass.Map_SizeY - 1
                     ' Only cells whose value is 1 to 32 are painted red; 0 and values above 32
                     ' keep their current pixel colour.
-                    If byteNavigationMap(x, Y) > 0 And byteNavigationMap(x, Y) <= 32 Then
+                    If byteNavigationMap(x, Y) > 0 And byteNavigationMap(x, Y) <= constMaxBufferSpaceCost Then
                         bmpSlamMap.SetPixel(x, Y, Color.Red)
                     End If
                 Next
