@@ -102,7 +102,7 @@ Module modAPICommands
             If Val(strTrimSpaces2(5)) >= 0 Then
                trfRangeFinders(Val(strTrimSpaces2(2))).sngMaxRange = ftnCmToMapUnits(Val(strTrimSpaces2(5)))
             Else
-               trfRangeFinders(Val(strTrimSpaces2(2))).sngMaxRange = 80
+               trfRangeFinders(Val(strTrimSpaces2(2))).sngMaxRange = constIR_MaxRange
             End If
 
             boolRangersAreEnabled = True

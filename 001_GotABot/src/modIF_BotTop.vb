@@ -76,14 +76,14 @@ Module modIF_BotTop
                 sngResult = sngMoveDistanceOrAngle
                 sngEventsTimeout = Math.Abs(sngResult / sngBotAngularVelocity * 2500) + sngStartOfMoveDelay + 4000
                 If sngResult > 0 Then
-                    sngResult = sngResult + 3
+                    sngResult = sngResult + constER1TurnHysterises
                 Else
-                    sngResult = sngResult + (-3)
+                    sngResult = sngResult - constER1TurnHysterises
                 End If
             Else
                 sngEventsTimeout = Math.Abs(ftnMapUnitsToInches(sngMoveDistanceOrAngle) / sngBotLinearVelocity * 2.54 * 2000) + sngStartOfMoveDelay + 4000
                 If sngResult > 0 Then
-                    sngResult = sngResult + ftnInchesToMapUnits(1)
+                    sngResult = sngResult + ftnInchesToMapUnits(constER1FwdHysterises)
                 Else
                     sngResult = sngResult - ftnInchesToMapUnits(1 / 3)
                 End If
@@ -162,14 +162,14 @@ Module modIF_BotTop
 
     Private Function ftnGetBattery(ByVal strParsedText() As String, ByVal strCommand As String) As String
         On Error Resume Next
-        Dim BotVoltage As Integer = 0
+        Dim intBotBatteryPercent As Integer = 0
         If boolRoboRealmBotSelected Then
             sngBotBatteryVoltage = CSng(Val(ftnGetVariableFromRR("battery"))) / 127 * 12.5
-            BotVoltage = Int(100 * (sngBotBatteryVoltage - 11.35) / 0.75) '12.1 to 11.35 900ma
-            If BotVoltage > 100 Then BotVoltage = 100 '12.1 to 11.35 900ma
-            If BotVoltage < 0 Then BotVoltage = 0
-            BotVoltage = Int(BotVoltage / 20) * 20
-            If Not GotABotClass.InvokeRequired Then strStatusBotVoltage = "Bot: " & BotVoltage.ToString & "%"
+            intBotBatteryPercent = Int(100 * (sngBotBatteryVoltage - 11.35) / 0.75) '12.1 to 11.35 900ma
+            If intBotBatteryPercent > 100 Then intBotBatteryPercent = 100 '12.1 to 11.35 900ma
+            If intBotBatteryPercent < 0 Then intBotBatteryPercent = 0
+            intBotBatteryPercent = Int(intBotBatteryPercent / 20) * 20
+            If Not GotABotClass.InvokeRequired Then strStatusBotVoltage = "Bot: " & intBotBatteryPercent.ToString & "%"
         ElseIf boolER1Selected And boolBotIsMoving = False Then
             strRecv = ftnER1_Communicate("input analog 15", "OK", 1100)
             strParsedText = strRecv.Split(CChar(" "))

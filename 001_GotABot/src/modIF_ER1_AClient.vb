@@ -605,7 +605,7 @@ Module modIF_ER1_AClient
                     state.workSocket = client
 
                     ' Receive data from the remote device.
-                    client.BeginReceive(state.byteReceiveBuffer, 0, 4096, SocketFlags.None, _
+                    client.BeginReceive(state.byteReceiveBuffer, 0, typeSocketClass.BufferSize, SocketFlags.None, _
                         New AsyncCallback(AddressOf subReceiveCallback), state)
                     GC.Collect()
 
@@ -682,7 +682,7 @@ Module modIF_ER1_AClient
 
                         ' Re-armed only while no error or shutdown is flagged. Otherwise receiving
                         ' stops for this socket.
-                        client.BeginReceive(state.byteReceiveBuffer, 0, 4096, SocketFlags.None, _
+                        client.BeginReceive(state.byteReceiveBuffer, 0, typeSocketClass.BufferSize, SocketFlags.None, _
                             New AsyncCallback(AddressOf subReceiveCallback), state)
 
                     End If

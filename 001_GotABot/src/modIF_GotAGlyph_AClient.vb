@@ -55,12 +55,12 @@ Module modIF_GotAGlyph_AClient
     Public Function ftnWaitForExpectedResponseGotAGlyph(ByVal strTextToWaitFor As String, ByVal intTimeOut As Integer) As String
         ' The deadline is absolute, but each poll can block for up to 150 ms, so a wait can run
         ' that much past intTimeOut.
-        Dim dateCurrentTime As DateTime = Now.AddMilliseconds(intTimeOut)
+        Dim dateTimeOut As DateTime = Now.AddMilliseconds(intTimeOut)
 
         ftnWaitForExpectedResponseGotAGlyph = ""
         Do
             ftnWaitForExpectedResponseGotAGlyph &= ftnGetTextGotAGlyph(150)
-        Loop Until Now > dateCurrentTime Or InStr(ftnWaitForExpectedResponseGotAGlyph, strTextToWaitFor) <> 0 Or boolStop Or boolShutDown
+        Loop Until Now > dateTimeOut Or InStr(ftnWaitForExpectedResponseGotAGlyph, strTextToWaitFor) <> 0 Or boolStop Or boolShutDown
         If InStr(ftnWaitForExpectedResponseGotAGlyph, "OK") <> 0 Then
             intNoResponseCounter = 0
         Else
@@ -207,7 +207,7 @@ Module modIF_GotAGlyph_AClient
                 Try
                     Dim socketSocketState As typeSocketClass = New typeSocketClass()
                     socketSocketState.workSocket = client
-                    client.BeginReceive(socketSocketState.byteReceiveBuffer, 0, 4096, 0, AddressOf subReceiveCallback, socketSocketState)
+                    client.BeginReceive(socketSocketState.byteReceiveBuffer, 0, typeSocketClass.BufferSize, 0, AddressOf subReceiveCallback, socketSocketState)
 
                     GC.Collect()
                 Catch ex As Exception
@@ -256,7 +256,7 @@ Module modIF_GotAGlyph_AClient
                     If Connected And Not boolShutDown And Not boolErrorDetected And Not client Is Nothing Then
                         ' No further read is posted once an error or shutdown is flagged. The send
                         ' loop then leaves and reconnects.
-                        client.BeginReceive(socketReadSocketState.byteReceiveBuffer, 0, 4096, 0, AddressOf subReceiveCallback, socketReadSocketState)
+                        client.BeginReceive(socketReadSocketState.byteReceiveBuffer, 0, typeSocketClass.BufferSize, 0, AddressOf subReceiveCallback, socketReadSocketState)
                     End If
                 Else
                     boolErrorDetected = True

@@ -113,7 +113,7 @@ Module modIF_GotAKinect_AClient
         Dim shortIndex, shortFindTheOK As Short
         Dim sngKinectCalibrate, sngKinectCurveAdjust, sngKinectRange As Single
         Dim shortFaceIndex As Short, intFaceTurnAmount As Integer
-        Dim intFaceForwardAmount As Integer
+        Dim intAudioTurnAmount As Integer
         Dim indexOfLaptop As Short
         strArray = strGotAKinectReceiveMessage.Split(CType(" ", Char()))
 
@@ -190,11 +190,11 @@ Module modIF_GotAKinect_AClient
                             intNoFaceCount = 0
                             ' The turn is the negated second value. It is skipped while the bot is
                             ' stopped or moving, and when its size is 10 or less.
-                            intFaceForwardAmount = -Val(strArray(2 + shortFaceIndex))
+                            intAudioTurnAmount = -Val(strArray(2 + shortFaceIndex))
                             If Not boolStop Then
                                 If Not boolBotIsMoving Then
-                                    If Math.Abs(intFaceForwardAmount) > 10 Then
-                                        tbpBotPose = ftnBotTurn(tbpBotPose, intFaceForwardAmount, False)
+                                    If Math.Abs(intAudioTurnAmount) > 10 Then
+                                        tbpBotPose = ftnBotTurn(tbpBotPose, intAudioTurnAmount, False)
                                     End If
                                 End If
                             End If
@@ -469,7 +469,7 @@ Module modIF_GotAKinect_AClient
                     state.workSocket = client
                     ' The state buffer must hold at least 4096 bytes. Otherwise BeginReceive
                     ' throws and the error flag is set.
-                    client.BeginReceive(state.byteReceiveBuffer, 0, 4096, SocketFlags.None, New AsyncCallback(AddressOf subReceiveCallback), state)
+                    client.BeginReceive(state.byteReceiveBuffer, 0, typeSocketClass.BufferSize, SocketFlags.None, New AsyncCallback(AddressOf subReceiveCallback), state)
                     GC.Collect()
                 Catch ex As Exception
                     boolErrorDetected = True
@@ -530,7 +530,7 @@ Module modIF_GotAKinect_AClient
                     ' Starts the next read. After an error or shutdown no further read is started
                     ' on this socket.
                     If boolErrorDetected = False And boolShutDown = False Then
-                        ReceiveClientSoc.BeginReceive(ReceiveStateObject.byteReceiveBuffer, 0, 4096, SocketFlags.None, New AsyncCallback(AddressOf subReceiveCallback), ReceiveStateObject)
+                        ReceiveClientSoc.BeginReceive(ReceiveStateObject.byteReceiveBuffer, 0, typeSocketClass.BufferSize, SocketFlags.None, New AsyncCallback(AddressOf subReceiveCallback), ReceiveStateObject)
                     End If
                 Else
                     ' A callback that arrives after the link has dropped sets the error flag, so

@@ -81,7 +81,7 @@ Module modIF_RoboRealm_AClient
         ' Sent on every exit (done, timeout, stop or collision); move = 0 is what
         ' AllowRRToControlBot reads as stop.
         ftnSetVariableRR("command", "stop")
-        ftnSetVariableRR("move", CStr(0))
+        ftnSetVariableRR("move", "0")
 
     End Sub
 
@@ -191,7 +191,6 @@ Module modIF_RoboRealm_AClient
         On Error Resume Next
         Dim strCommand As String
         Dim strResponse As String = ""
-        Dim strFinal As String
 
         'To change a variable use the set_variable command, and provide the name of the variable
         ' you wish to set along with the desired value.
@@ -202,10 +201,9 @@ Module modIF_RoboRealm_AClient
         strCommand = strCommand.Replace("YYYY", strValue)
 
         strResponse = ftnSendCommandRR(strCommand)
-        strFinal = strResponse
 
         GC.Collect()
-        Return strFinal
+        Return strResponse
     End Function
 
     ''' <summary>
@@ -247,8 +245,7 @@ Module modIF_RoboRealm_AClient
         ByVal intTimeOut As Integer) As String
 
         On Error Resume Next
-        Dim dteStartTime As Date = Now
-        Dim dteEndTime As Date = dteStartTime.AddMilliseconds(intTimeOut)
+        Dim dteEndTime As Date = Now.AddMilliseconds(intTimeOut)
         ftnWaitForExpectedResponseRR = ""
         Do
             ' ftnGetTextRR(False) does not block, so this loop spins and appends the current
@@ -417,7 +414,7 @@ Module modIF_RoboRealm_AClient
                 Try
                     Dim State As New typeSocketClass
                     State.workSocket = client
-                    client.BeginReceive(State.byteReceiveBuffer, 0, 4096, SocketFlags.None, New AsyncCallback(AddressOf subReceiveCallback), State)
+                    client.BeginReceive(State.byteReceiveBuffer, 0, typeSocketClass.BufferSize, SocketFlags.None, New AsyncCallback(AddressOf subReceiveCallback), State)
                     GC.Collect()
 
                 Catch ex As Exception
@@ -470,7 +467,7 @@ Module modIF_RoboRealm_AClient
                     End If
                     If Not boolErrorDetected Then
                         ' Get the rest of the data.
-                        client.BeginReceive(state.byteReceiveBuffer, 0, 4096, SocketFlags.None, AddressOf subReceiveCallback, state)
+                        client.BeginReceive(state.byteReceiveBuffer, 0, typeSocketClass.BufferSize, SocketFlags.None, AddressOf subReceiveCallback, state)
                     End If
                 End If
 

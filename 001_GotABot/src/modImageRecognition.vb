@@ -22,7 +22,7 @@ Module modImageRecognition
 
     Public Sub subEndImageRecognition()
         'ending image recognition
-        'turn off Emgious and roboRealm recognition
+        'turn off Emgu and roboRealm recognition
         If ftnVisualRecognizerEnabled() Then
             ' The producer flag is cleared before the queue is cleared.
             classAddImageToQueue.boolGetMoreRecognizedImages = False
@@ -78,7 +78,7 @@ Module modImageRecognition
                     'get images from RoboRealm
                     If boolEnableLocalRR Then subGetMoreFiducialRecognitions()
 
-                    'get images from recognizer (robo or emgious)
+                    'get images from recognizer (robo or Emgu)
                     If ftnVisualRecognizerEnabled() Then
                         subGetMoreRecognitions()
                     End If
@@ -92,12 +92,12 @@ Module modImageRecognition
             Dim i As Integer = 0
             Dim k As Integer = 0
 
-            Dim strEmgiousText As String = ""
+            Dim strRecognizerText As String = ""
             ' The appended " EndOfText" leaves a last, non-empty segment after the split. LF is
             ' removed and the text is split on CR, so CRLF and CR line ends are both handled.
-            strEmgiousText = ftnGetTextFromRecognizer() & " EndOfText"
-            strEmgiousText = strEmgiousText.Replace(vbLf, "")
-            Dim strAll() As String = strEmgiousText.Split(Chr(13))
+            strRecognizerText = ftnGetTextFromRecognizer() & " EndOfText"
+            strRecognizerText = strRecognizerText.Replace(vbLf, "")
+            Dim strAll() As String = strRecognizerText.Split(Chr(13))
             While i <= UBound(strAll) And Not boolShutDown
                 If InStr(strAll(i), "object") <> 0 Then
                     Dim intLoc As Integer = strAll(i).IndexOf("object")

@@ -390,7 +390,7 @@ Module modLocalRccClient
                         .workSocket = client
                     }
                     'begin receive command
-                    client.BeginReceive(state.byteReceiveBuffer, 0, 4096, 0, New AsyncCallback(AddressOf subReceiveCallback), state)
+                    client.BeginReceive(state.byteReceiveBuffer, 0, typeSocketClass.BufferSize, 0, New AsyncCallback(AddressOf subReceiveCallback), state)
 
                     GC.Collect()
 
@@ -468,7 +468,7 @@ Module modLocalRccClient
                     If Connected And (boolShutDown = False) And (boolErrorDetected = False) And (socketClient IsNot Nothing) Then
                         ' If any flag fails here, receiving stops for good and the send loop in
                         ' subMain ends, leading to a reconnect.
-                        socketClient.BeginReceive(state.byteReceiveBuffer, 0, 4096, 0, New AsyncCallback(AddressOf subReceiveCallback), state)
+                        socketClient.BeginReceive(state.byteReceiveBuffer, 0, typeSocketClass.BufferSize, 0, New AsyncCallback(AddressOf subReceiveCallback), state)
                     End If
 
                 Else

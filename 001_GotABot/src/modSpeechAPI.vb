@@ -32,10 +32,10 @@ Module modSpeechAPI
         '*********************
         'if the command starts with "command" then send the remainder of the string to the bot
         Dim strToAdd As String
-        Dim strTimeAndsomethingelse() As String
+        Dim strCommandWords() As String
 
         'do parts
-        strTimeAndsomethingelse = strParts(0).Split(" "c)
+        strCommandWords = strParts(0).Split(" "c)
 
 
         ' Keywords are matched with InStr as plain substrings, and the first matching branch wins,
@@ -115,11 +115,8 @@ Module modSpeechAPI
 
                 'get time
             ElseIf InStr(strVoiceCommand, "time") <> 0 Then
-                Dim dte As Date = DateTime.Now
-                Dim sTime = dte.ToShortTimeString
-
                 ' ToShortTimeString follows the current culture, e.g. "3:05 PM" in US English.
-                ftnSendCommand("play phrase '" & sTime & "'")
+                ftnSendCommand("play phrase '" & DateTime.Now.ToShortTimeString & "'")
 
 
                 'if the string is stop then stop the bot
@@ -141,7 +138,7 @@ Module modSpeechAPI
                 tbpBotPose = ftnLocalize_Top(tbpBotPose)
 
                 'if the string contains the word, move and the word , then it is drive to a point
-            ElseIf InStr(strVoiceCommand, "move") <> 0 And InStr(strVoiceCommand, ",") <> 0 And UBound(strTimeAndsomethingelse) >= 3 Then
+            ElseIf InStr(strVoiceCommand, "move") <> 0 And InStr(strVoiceCommand, ",") <> 0 And UBound(strCommandWords) >= 3 Then
 
                 'if the robot is looking for a face then go to scan mode
                 If boolLookAtMe = True Then
@@ -150,8 +147,8 @@ Module modSpeechAPI
 
                 ' Word 2 is X and word 3 is Y. A value that fails to convert leaves that
                 ' coordinate as it was.
-                tmcDestination.X = strTimeAndsomethingelse(2)
-                tmcDestination.Y = strTimeAndsomethingelse(3)
+                tmcDestination.X = strCommandWords(2)
+                tmcDestination.Y = strCommandWords(3)
 
                 subDrawDestination(tmcDestination)
 
@@ -225,7 +222,7 @@ Module modSpeechAPI
 
                 '*******  commands to turn degrees
                 ' if the string contains the word, move and the word degrees then turn degrees
-            ElseIf InStr(strVoiceCommand, "move") <> 0 And InStr(strVoiceCommand, "degrees") <> 0 And UBound(strTimeAndsomethingelse) >= 2 Then
+            ElseIf InStr(strVoiceCommand, "move") <> 0 And InStr(strVoiceCommand, "degrees") <> 0 And UBound(strCommandWords) >= 2 Then
 
                 'if the robot is looking for a face then go to scan mode
                 If boolLookAtMe = True Then
@@ -234,7 +231,7 @@ Module modSpeechAPI
 
                 ' Val reads the leading number of the word and returns 0 when there is none, so
                 ' "command move 90 degrees" passes 90.
-                tbpBotPose = ftnBotTurn(tbpBotPose, Val(strTimeAndsomethingelse(2)), False)
+                tbpBotPose = ftnBotTurn(tbpBotPose, Val(strCommandWords(2)), False)
 
             ElseIf InStr(strVoiceCommand, "move") <> 0 Then
 
@@ -249,10 +246,10 @@ Module modSpeechAPI
                 ' statement fails and the pose stays unchanged.
                 If InStr(strVoiceCommand, " cm") <> 0 Then
                     'move x cm
-                    tbpBotPose = ftnBotFwd(tbpBotPose, ftnCmToMapUnits(Val(strTimeAndsomethingelse(2))))
+                    tbpBotPose = ftnBotFwd(tbpBotPose, ftnCmToMapUnits(Val(strCommandWords(2))))
                 Else
                     'move x inches
-                    tbpBotPose = ftnBotFwd(tbpBotPose, ftnInchesToMapUnits(Val(strTimeAndsomethingelse(2))))
+                    tbpBotPose = ftnBotFwd(tbpBotPose, ftnInchesToMapUnits(Val(strCommandWords(2))))
                 End If
                 '****** end of movement commnads
 
@@ -280,10 +277,10 @@ Module modSpeechAPI
             GotABotClass.subRedraw(tbpBotPose)
 
 
-        ElseIf UBound(strTimeAndsomethingelse) >= 2 And InStr(strVoiceCommand, "distance") <> 0 Then
+        ElseIf UBound(strCommandWords) >= 2 And InStr(strVoiceCommand, "distance") <> 0 Then
             'set accelerometer in pixels per second for a move command
-            tmcAccelerometerDistance.X = ftnCmToMapUnits(Val(strTimeAndsomethingelse(1)))
-            tmcAccelerometerDistance.Y = ftnCmToMapUnits(Val(strTimeAndsomethingelse(2)))
+            tmcAccelerometerDistance.X = ftnCmToMapUnits(Val(strCommandWords(1)))
+            tmcAccelerometerDistance.Y = ftnCmToMapUnits(Val(strCommandWords(2)))
 
         End If
 

@@ -79,7 +79,7 @@ Module modThreadControl
 
     ' ----- LocalizeMoving2Dscan ---------------------------------------------------
     Private LocalizeMoving2DscanMainThread As Thread
-    Private WithEvents evntLocalizeMoving2Dscan _
+    Private WithEvents classNewLocalizeMoving2Dscan _
                         As modLocalizeMoving2Dscan.classLocalizeMoving2Dscan
     Public Delegate Sub DelegateevntLocalizeMoving2Dscan()
 
@@ -143,8 +143,8 @@ Module modThreadControl
         ftnStartThread(AddressOf classNewRoboRealmClient.MainRoboRealm)
         classNewLocalizeMovingVisual = New modLocalizeMovingVisual.classLocalizeMovingVisual
         LocalizeMovingVisualMainThread = ftnStartThread(AddressOf classNewLocalizeMovingVisual.subLocalizeWhileMovingVisual_Top)
-        evntLocalizeMoving2Dscan = New modLocalizeMoving2Dscan.classLocalizeMoving2Dscan
-        LocalizeMoving2DscanMainThread = ftnStartThread(AddressOf evntLocalizeMoving2Dscan.subLocalizeWhileMoving2Dscan_Top)
+        classNewLocalizeMoving2Dscan = New modLocalizeMoving2Dscan.classLocalizeMoving2Dscan
+        LocalizeMoving2DscanMainThread = ftnStartThread(AddressOf classNewLocalizeMoving2Dscan.subLocalizeWhileMoving2Dscan_Top)
         classNewObstacleMoving = New modPreventCollisions.classObstacleMoving
         ftnStartThread(AddressOf classNewObstacleMoving.subPreventCollisions)
         classNewAddImageToQueue = New modImageRecognition.classAddImageToQueue
