@@ -136,10 +136,9 @@ Module modMapDraw
 
         If boolShowMore = False Or GotABotClass.InvokeRequired = True Then Exit Sub
 
-        ' CShort rounds to the nearest whole cell, with halves going to even, so 2.5 becomes 2.
-        ' The result then passes through subCheckMapArrayLimits as Int16 and is read back.
-        sngX1 = CShort(tbpBotPose.Location.X - tbpBotPose.LocationUncertainty.X)
-        sngY1 = CShort(tbpBotPose.Location.Y - tbpBotPose.LocationUncertainty.Y)
+        ' The corner then passes through subCheckMapArrayLimits as Int16 and is read back.
+        sngX1 = tbpBotPose.Location.X - tbpBotPose.LocationUncertainty.X
+        sngY1 = tbpBotPose.Location.Y - tbpBotPose.LocationUncertainty.Y
 
         shtX = CShort(sngX1)
         shtY = CShort(sngY1)
@@ -149,10 +148,10 @@ Module modMapDraw
         sngY1 = shtY
         sngX1 = shtX
 
-        ' The far corner is rounded and clamped the same way, so the rectangle stays inside the
+        ' The far corner is clamped the same way, so the rectangle stays inside the
         ' map area.
-        sngX2 = CShort(tbpBotPose.Location.X + tbpBotPose.LocationUncertainty.X)
-        sngY2 = CShort(tbpBotPose.Location.Y + tbpBotPose.LocationUncertainty.Y)
+        sngX2 = tbpBotPose.Location.X + tbpBotPose.LocationUncertainty.X
+        sngY2 = tbpBotPose.Location.Y + tbpBotPose.LocationUncertainty.Y
 
         shtX = CShort(sngX2)
         shtY = CShort(sngY2)
@@ -170,14 +169,14 @@ Module modMapDraw
         'Draw left orientation arrow of region of uncertainty
         grfMap.DrawLine(Pens.YellowGreen, _
                                               tbpBotPose.Location.X * sngZoom, tbpBotPose.Location.Y * sngZoom, _
-                                              CInt(tbpBotPose.Location.X * sngZoom + sngBotDiameter / sngGridSize * sngZoom / 2 * Math.Cos(ftnDegreeToRadian(CShort(tbpBotPose.Orientation + tbpBotPose.OrientationUncertainty)))), _
-                                              CInt(tbpBotPose.Location.Y * sngZoom - sngBotDiameter / sngGridSize * sngZoom / 2 * Math.Sin(ftnDegreeToRadian(CShort((tbpBotPose.Orientation + tbpBotPose.OrientationUncertainty))))))
+                                              CInt(tbpBotPose.Location.X * sngZoom + sngBotDiameter / sngGridSize * sngZoom / 2 * Math.Cos(ftnDegreeToRadian(tbpBotPose.Orientation + tbpBotPose.OrientationUncertainty))), _
+                                              CInt(tbpBotPose.Location.Y * sngZoom - sngBotDiameter / sngGridSize * sngZoom / 2 * Math.Sin(ftnDegreeToRadian(tbpBotPose.Orientation + tbpBotPose.OrientationUncertainty))))
 
         'Draw right orientation arrow of region of uncertainty
         grfMap.DrawLine(Pens.YellowGreen, _
                                               tbpBotPose.Location.X * sngZoom, tbpBotPose.Location.Y * sngZoom, _
-                                              CInt(tbpBotPose.Location.X * sngZoom + sngBotDiameter / sngGridSize * sngZoom / 2 * Math.Cos(ftnDegreeToRadian(CShort(tbpBotPose.Orientation - tbpBotPose.OrientationUncertainty)))), _
-                                              CInt(tbpBotPose.Location.Y * sngZoom - sngBotDiameter / sngGridSize * sngZoom / 2 * Math.Sin(ftnDegreeToRadian(CShort((tbpBotPose.Orientation - tbpBotPose.OrientationUncertainty))))))
+                                              CInt(tbpBotPose.Location.X * sngZoom + sngBotDiameter / sngGridSize * sngZoom / 2 * Math.Cos(ftnDegreeToRadian(tbpBotPose.Orientation - tbpBotPose.OrientationUncertainty))), _
+                                              CInt(tbpBotPose.Location.Y * sngZoom - sngBotDiameter / sngGridSize * sngZoom / 2 * Math.Sin(ftnDegreeToRadian(tbpBotPose.Orientation - tbpBotPose.OrientationUncertainty))))
 
         grfMap.Flush()
         grfMap.Dispose()
@@ -467,7 +466,7 @@ Module modMapDraw
 
         Dim boolCloseToWall As Boolean
         Dim typPoint As typeMapCoordinate
-        Dim typNewDanger As typeMapCoordinate
+        Dim typNextStep As typeMapCoordinate
 
         If boolShowMore = False Or GotABotClass.InvokeRequired = True Then Exit Sub
 
@@ -477,26 +476,24 @@ Module modMapDraw
         'Determine path by identifying path step with lowest cost
         boolCloseToWall = False
 
-        ' Int truncates the bot position to a whole cell, so the path lookup starts from a cell
-        ' index.
-        typNewDanger.X = Int(tbpBotPose.Location.X)
-        typNewDanger.Y = Int(tbpBotPose.Location.Y)
+        typNextStep.X = tbpBotPose.Location.X
+        typNextStep.Y = tbpBotPose.Location.Y
         ' typPoint holds the previous step, so the loop can tell when a step no longer moves.
         typPoint = tbpBotPose.Location
 
-        typNewDanger = ftnFindLowestCostNeighbor(typNewDanger, boolCloseToWall)
+        typNextStep = ftnFindLowestCostNeighbor(typNextStep, boolCloseToWall)
 
-        subHighLightPathStep(typNewDanger.X, typNewDanger.Y, boolCloseToWall)
+        subHighLightPathStep(typNextStep.X, typNextStep.Y, boolCloseToWall)
 
         ' And binds tighter than Or here, so the loop runs while the step's Y changed, or while X
         ' changed and the cell does not hold 4096; boolStop or boolShutDown ends it either way.
-        Do While (intPathArray(typNewDanger.X, typNewDanger.Y) <> 4096 And typNewDanger.X <> typPoint.X Or typNewDanger.Y <> typPoint.Y) And Not boolStop And Not boolShutDown
+        Do While (intPathArray(typNextStep.X, typNextStep.Y) <> constDestinationCost And typNextStep.X <> typPoint.X Or typNextStep.Y <> typPoint.Y) And Not boolStop And Not boolShutDown
             'Still a point in the path
 
-            typPoint = typNewDanger
-            typNewDanger = ftnFindLowestCostNeighbor(typNewDanger, boolCloseToWall)
+            typPoint = typNextStep
+            typNextStep = ftnFindLowestCostNeighbor(typNextStep, boolCloseToWall)
 
-            subHighLightPathStep(typNewDanger.X, typNewDanger.Y, boolCloseToWall)
+            subHighLightPathStep(typNextStep.X, typNextStep.Y, boolCloseToWall)
         Loop
 
         ' The bot and destination are drawn last so they sit on top of the highlighted steps.
@@ -568,7 +565,7 @@ Module modMapDraw
         ' worker until the draw has run. This is skipped once boolShutDown is set or when detail
         ' display is off.
         If GotABotClass.InvokeRequired And Not boolShutDown And boolShowMore Then
-            Dim p As New DelegateDrawSmallBlueCircle(AddressOf subDrawSmallRedCircle)
+            Dim p As New DelegateDrawSmallRedCircle(AddressOf subDrawSmallRedCircle)
 
             GotABotClass.Invoke(p, New Object() {tmcMapLocation})
 

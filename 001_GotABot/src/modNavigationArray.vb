@@ -53,7 +53,7 @@ Module modNavigationArray
 
     Public Sub subAddBufferSpace()
 
-        Dim shortLoop As Short
+        Dim shortDistance As Short
         Dim shortX As Short
         Dim shortXMin As Short
         Dim shortXMax As Short
@@ -65,7 +65,7 @@ Module modNavigationArray
         Dim tmcNeighborLocation As typeMapCoordinate
         Dim shortMapSizeX As Short
         Dim shortMapSizeY As Short
-        Dim intMaxToothpickRange As Short
+        Dim intMaxBufferRange As Short
 
         shortMapSizeX = GotABotClass.Map_SizeX
         shortMapSizeY = GotABotClass.Map_SizeY
@@ -81,7 +81,7 @@ Module modNavigationArray
         If intBufferSpaceMaxSize = 0 Then
             intBufferSpaceMaxSize = 1
         End If
-        intMaxToothpickRange = intBufferSpaceMaxSize * sngGridSize
+        intMaxBufferRange = intBufferSpaceMaxSize * sngGridSize
 
         For shortX = 0 To shortMapSizeX - 1
             For shortY = 0 To shortMapSizeY - 1
@@ -107,13 +107,13 @@ Module modNavigationArray
                     For tmcNeighborLocation.X = shortXMin To shortXMax
                         For tmcNeighborLocation.Y = shortyMin To shortyMax
                             If boolOccupiedCell(tmcNeighborLocation.X, tmcNeighborLocation.Y) = False Then
-                                shortLoop = ftnDistanceBetweenLocations(tmcLocation, tmcNeighborLocation)
-                                If shortLoop <= intMaxToothpickRange Then
+                                shortDistance = ftnDistanceBetweenLocations(tmcLocation, tmcNeighborLocation)
+                                If shortDistance <= intMaxBufferRange Then
                                     ' Buffer cost falls one per inch from 32 at the wall, with a
                                     ' floor of 2. Example: 10 inches away gives 22.
-                                    shortValue = 32 - ftnMapUnitsToInches(shortLoop)
-                                    If shortValue < 2 Then
-                                        shortValue = 2
+                                    shortValue = constMaxBufferSpaceCost - ftnMapUnitsToInches(shortDistance)
+                                    If shortValue < constMinimumBufferSpaceCost Then
+                                        shortValue = constMinimumBufferSpaceCost
                                     End If
                                     ' Keeps the highest value, so overlapping buffers from several
                                     ' walls never lower a cell. Occupied cells are never written

@@ -39,11 +39,11 @@ Module modNavigationPath
         ' Buffer cost is 32 minus inches to a wall, so a value above this threshold means the cell
         ' is closer than the bot radius. Example: radius 8 inches gives about 24, so values 25 to
         ' 31 become constNearWall.
-        byteNoGoNearWallSpaceThreshold = 32 - ftnMapUnitsToInches(sngBotRadius) - 0.5
+        byteNoGoNearWallSpaceThreshold = constMaxBufferSpaceCost - ftnMapUnitsToInches(sngBotRadius) - 0.5
         ' Floored at 2 to match the lowest buffer value.
-        byteCeilingThreshold = 32 - intBufferSpaceMaxSize
-        If byteCeilingThreshold < 2 Then
-            byteCeilingThreshold = 2
+        byteCeilingThreshold = constMaxBufferSpaceCost - intBufferSpaceMaxSize
+        If byteCeilingThreshold < constMinimumBufferSpaceCost Then
+            byteCeilingThreshold = constMinimumBufferSpaceCost
         End If
 
         For shortX = 0 To GotABotClass.Map_SizeX - 0
@@ -51,7 +51,7 @@ Module modNavigationPath
                 bytePixel = byteNavigationMap(shortX, shortY)
                 If bytePixel = 255 Then
                     intPathArray(shortX, shortY) = 65535
-                ElseIf bytePixel > byteNoGoNearWallSpaceThreshold And bytePixel < 32 Then
+                ElseIf bytePixel > byteNoGoNearWallSpaceThreshold And bytePixel < constMaxBufferSpaceCost Then
                     intPathArray(shortX, shortY) = constNearWall
                 ElseIf bytePixel >= byteCeilingThreshold Then
                     intPathArray(shortX, shortY) = 4 + bytePixel
@@ -97,8 +97,8 @@ Module modNavigationPath
             intMaxThreshold = constNearWall
         End If
 
-        ' Only flags from encodNearWallMax upward are cleared.
-        For intTestValue = encodNearWallMax To UBound(boolLocationDefined)
+        ' Only flags from constDestinationCost upward are cleared.
+        For intTestValue = constDestinationCost To UBound(boolLocationDefined)
             boolLocationDefined(intTestValue) = False
         Next
 
@@ -107,8 +107,8 @@ Module modNavigationPath
 
         ' The timeout applies only while boolSlam is set.
         datetimeTimeOut = Now.AddMilliseconds(constTimeOut)
-        intRoutingCodeHighestCalculated = encodNearWallMax
-        Do While (intPathArray(tmcStartLocation.X, tmcStartLocation.Y) < encodNearWallMax) And (intRoutingCodeLoop < constEncodMaxLimit) And (boolShutDown = False) And (boolStop = False) And ((boolSlam = False) Or (Now < datetimeTimeOut)) And (intRoutingCodeLoop - intRoutingCodeHighestCalculated <= constNearWall)
+        intRoutingCodeHighestCalculated = constDestinationCost
+        Do While (intPathArray(tmcStartLocation.X, tmcStartLocation.Y) < constDestinationCost) And (intRoutingCodeLoop < constEncodMaxLimit) And (boolShutDown = False) And (boolStop = False) And ((boolSlam = False) Or (Now < datetimeTimeOut)) And (intRoutingCodeLoop - intRoutingCodeHighestCalculated <= constNearWall)
             For shortX = 0 To shortMapSizeX
                 For shortY = 0 To shortMapSizeY
                     If intPathArray(shortX, shortY) = intRoutingCodeLoop Then
@@ -229,7 +229,7 @@ Module modNavigationPath
                     End With
                     intPathArrayCell = intPathArray(shortX, shortY)
                     ' Compares with the shared tmcDestination, not a parameter.
-                    If ((intPathArrayCell >= encodNearWallMax) And (intPathArrayCell < intPathArray(tmcMapCell.X, tmcMapCell.Y))) Or (tmcTestCell.X = tmcDestination.X And tmcTestCell.Y = tmcDestination.Y) Then
+                    If ((intPathArrayCell >= constDestinationCost) And (intPathArrayCell < intPathArray(tmcMapCell.X, tmcMapCell.Y))) Or (tmcTestCell.X = tmcDestination.X And tmcTestCell.Y = tmcDestination.Y) Then
                         tmcMapCell.X = shortX
                         tmcMapCell.Y = shortY
                     End If
@@ -310,10 +310,9 @@ Module modNavigationPath
             tmcNextLocation = tmcCurrentLocation
             tmcCurrentLocation = ftnFindLowestCostNeighbor(tmcNextLocation, boolNearWall)
             Call subDoEventsIfMainThread()
-        Loop Until (boolShutDown = True) Or (boolStop = True) Or ((boolSlam = True) And (Now > datetimeTimeOut)) Or (Abs(ftnAngleDifference(ftnP1ToP2Angle(tmcNextLocation, tmcCurrentLocation), sngOrientation)) >= 4) Or (intPathArray(tmcCurrentLocation.X, tmcCurrentLocation.Y) < encodNearWallMax) Or (intPathArray(tmcCurrentLocation.X, tmcCurrentLocation.Y) >= intPathArray(tmcNextLocation.X, tmcNextLocation.Y)) Or ftnMapLocationsEqual(tmcCurrentLocation, tmcDestination)
-        tmcNextLocation = tmcCurrentLocation
+        Loop Until (boolShutDown = True) Or (boolStop = True) Or ((boolSlam = True) And (Now > datetimeTimeOut)) Or (Abs(ftnAngleDifference(ftnP1ToP2Angle(tmcNextLocation, tmcCurrentLocation), sngOrientation)) >= 4) Or (intPathArray(tmcCurrentLocation.X, tmcCurrentLocation.Y) < constDestinationCost) Or (intPathArray(tmcCurrentLocation.X, tmcCurrentLocation.Y) >= intPathArray(tmcNextLocation.X, tmcNextLocation.Y)) Or ftnMapLocationsEqual(tmcCurrentLocation, tmcDestination)
 
-        Return tmcNextLocation
+        Return tmcCurrentLocation
 
     End Function
 
@@ -362,19 +361,19 @@ Module modNavigationPath
             ' buffer can still drive out of it.
             If byteTraversabilitySensorData > byteTraversabilityCurrent Then
                 sngDistanceBetweenLocations = ftnDistanceBetweenLocations(tmcStartLocation, tmcMapCell)
-                If (sngDistanceBetweenLocations >= ftnInchesToMapUnits(65) * sngBotMovementAccuracy) And (byteTraversabilitySensorData > 32 - intBufferSpaceMaxSize) Then
+                If (sngDistanceBetweenLocations >= ftnInchesToMapUnits(65) * sngBotMovementAccuracy) And (byteTraversabilitySensorData > constMaxBufferSpaceCost - intBufferSpaceMaxSize) Then
                     boolClearPath = False
                     Exit For
-                ElseIf (sngDistanceBetweenLocations >= ftnInchesToMapUnits(40) * sngBotMovementAccuracy) And (byteTraversabilitySensorData > 32 - intBufferSpaceMaxSize + 2) Then
+                ElseIf (sngDistanceBetweenLocations >= ftnInchesToMapUnits(40) * sngBotMovementAccuracy) And (byteTraversabilitySensorData > constMaxBufferSpaceCost - intBufferSpaceMaxSize + 2) Then
                     boolClearPath = False
                     Exit For
-                ElseIf ((sngDistanceBetweenLocations >= ftnInchesToMapUnits(12) * sngBotMovementAccuracy) Or (ftnMapUnitsToInches(tbpBotPose.LocationUncertainty.X + tbpBotPose.LocationUncertainty.Y) * sngGridSize > ftnInchesToMapUnits(23))) And (byteTraversabilitySensorData > (32 - intBufferSpaceMaxSize) + 5) Then
+                ElseIf ((sngDistanceBetweenLocations >= ftnInchesToMapUnits(12) * sngBotMovementAccuracy) Or (ftnMapUnitsToInches(tbpBotPose.LocationUncertainty.X + tbpBotPose.LocationUncertainty.Y) * sngGridSize > ftnInchesToMapUnits(23))) And (byteTraversabilitySensorData > (constMaxBufferSpaceCost - intBufferSpaceMaxSize) + 5) Then
                     boolClearPath = False
                     Exit For
-                ElseIf (ftnMapUnitsToInches(tbpBotPose.LocationUncertainty.X + tbpBotPose.LocationUncertainty.Y) * sngGridSize > ftnInchesToMapUnits(23)) And (byteTraversabilitySensorData > (32 - intBufferSpaceMaxSize) + 2) Then
+                ElseIf (ftnMapUnitsToInches(tbpBotPose.LocationUncertainty.X + tbpBotPose.LocationUncertainty.Y) * sngGridSize > ftnInchesToMapUnits(23)) And (byteTraversabilitySensorData > (constMaxBufferSpaceCost - intBufferSpaceMaxSize) + 2) Then
                     boolClearPath = False
                     Exit For
-                ElseIf byteTraversabilitySensorData > (32 - intBufferSpaceMaxSize) + 5 Then
+                ElseIf byteTraversabilitySensorData > (constMaxBufferSpaceCost - intBufferSpaceMaxSize) + 5 Then
                     boolClearPath = False
                     Exit For
                 End If
@@ -405,7 +404,7 @@ Module modNavigationPath
             trvLocationVector.sngAngle = ftnConvertTo360(ftnP1ToP2Angle(tmcStartLocation, tmcEndLocation) - tbpBotPose.Orientation)
             trvLocationVector.sngRange = trvLocationVector.sngRange + ftnInchesToMapUnits(9)
             tmcMapLocation = ftnLocationFromPossibleBotLocation(tmcStartLocation, trvLocationVector)
-            If byteNavigationMap(tmcMapLocation.X, tmcMapLocation.Y) > (32 - intBufferSpaceMaxSize) Then
+            If byteNavigationMap(tmcMapLocation.X, tmcMapLocation.Y) > (constMaxBufferSpaceCost - intBufferSpaceMaxSize) Then
                 trvLocationVector.sngRange = trvLocationVector.sngRange - ftnInchesToMapUnits(12)
                 tmcReturnValue = ftnLocationFromPossibleBotLocation(tmcStartLocation, trvLocationVector)
             End If

@@ -9,7 +9,6 @@ Public Module modPublicDeclarations
     Public ticCameraResolution As typeImageCoordinate
     Public tmcDestination As typeMapCoordinate
     Public Const constDestinationCost As UShort = 4096
-    Public Const encodNearWallMax As UShort = constDestinationCost   ' lowest wavefront code that counts as reached
     Public Const constMaxPathCost As UShort = 60000
     Public tbpBotPose As typeBotPose
     Public intDrivingSequenceNumber As Short
@@ -63,7 +62,7 @@ Public Module modPublicDeclarations
     ''' CByte rounds to nearest and throws if the result falls outside 0 to 255, which would
     ''' fail module initialization.
     ''' </summary>
-    Public byteNoGoNearWallSpaceThreshold As Byte = CByte(32 - ftnMapUnitsToInches(sngBotRadius) - 0.5)
+    Public byteNoGoNearWallSpaceThreshold As Byte = CByte(constMaxBufferSpaceCost - ftnMapUnitsToInches(sngBotRadius) - 0.5)
     Public sngBotLinearVelocity As Single = 20
     Public sngBotLinearAcceleration As Single = 70
     ''' <summary>

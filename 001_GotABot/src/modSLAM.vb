@@ -367,7 +367,7 @@ Module modSLAM
     Public Sub subPostSlamMove()
 
 
-        Dim intNameSequence As Integer
+        Dim intSecond As Integer
 
         ' -----------------------
         ' Wait shutter Speed time if option is on
@@ -377,11 +377,11 @@ Module modSLAM
         If frmSlam.radioWaitForScan.Checked = True Then
 
             ' Counts down in one-second waits; with updnTime at 3 the status shows 3, 2, 1.
-            For intNameSequence = 1 To frmSlam.updnTime.Value
-                strStatusDriving = intDrivingSequenceNumber & ":  Waiting For Range Data " & (frmSlam.updnTime.Value - intNameSequence + 1).ToString
+            For intSecond = 1 To frmSlam.updnTime.Value
+                strStatusDriving = intDrivingSequenceNumber & ":  Waiting For Range Data " & (frmSlam.updnTime.Value - intSecond + 1).ToString
                 Call GotABotClass.subUpdateStatusLine()
                 Call subWait(1000)
-            Next intNameSequence
+            Next intSecond
 
         End If
 
@@ -681,7 +681,7 @@ Module modSLAM
         ' Mark globavsl unit squares in triangle formed by mimimum of Range or MaxRange
 
         sngLastMapSize = ftnMinValue(trvScanVectors(intScanVectorNumber).sngRange, _
-                                      ftnInchesToMapUnits(177)) - sngGridSize
+                                      ftnInchesToMapUnits(intScanVectorsMaxRange)) - sngGridSize
 
         ' Same open run as for rangers, but capped at 177 inches regardless of the sensor.
         For intY = 0 To CInt(sngLastMapSize)
@@ -1005,25 +1005,25 @@ Module modSLAM
                     ' See if new Map is available.  Boolean true if yes and added to Map already
                     ' ------------------
                     If boolFoundMap = False Then
-                        tmcMapLocation = ftnConvertToTMC(CShort(tbpBotPose.Location.X + intX), _
-                                                                CShort(tbpBotPose.Location.Y + intY))
+                        tmcMapLocation = ftnConvertToTMC(tbpBotPose.Location.X + intX, _
+                                                                tbpBotPose.Location.Y + intY)
                         ' The ByRef call clamps tmcMapLocation in place, so an off-map probe
                         ' returns the clamped border cell.
                         boolFoundMap = ftnLocationUnexploredAndReachable(tmcMapLocation)
                     End If
                     If boolFoundMap = False Then
-                        tmcMapLocation = ftnConvertToTMC(CShort(tbpBotPose.Location.X - intX), _
-                                                                CShort(tbpBotPose.Location.Y + intY))
+                        tmcMapLocation = ftnConvertToTMC(tbpBotPose.Location.X - intX, _
+                                                                tbpBotPose.Location.Y + intY)
                         boolFoundMap = ftnLocationUnexploredAndReachable(tmcMapLocation)
                     End If
                     If boolFoundMap = False Then
-                        tmcMapLocation = ftnConvertToTMC(CShort(tbpBotPose.Location.X + intX), _
-                                                                CShort(tbpBotPose.Location.Y - intY))
+                        tmcMapLocation = ftnConvertToTMC(tbpBotPose.Location.X + intX, _
+                                                                tbpBotPose.Location.Y - intY)
                         boolFoundMap = ftnLocationUnexploredAndReachable(tmcMapLocation)
                     End If
                     If boolFoundMap = False Then
-                        tmcMapLocation = ftnConvertToTMC(CShort(tbpBotPose.Location.X - intX), _
-                                                                CShort(tbpBotPose.Location.Y - intY))
+                        tmcMapLocation = ftnConvertToTMC(tbpBotPose.Location.X - intX, _
+                                                                tbpBotPose.Location.Y - intY)
                         boolFoundMap = ftnLocationUnexploredAndReachable(tmcMapLocation)
                     End If
 

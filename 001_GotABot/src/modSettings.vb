@@ -175,13 +175,13 @@ Public Module modSettings
         strUnits = objSettings.xml_strUnits
         ' The threshold is 32 minus the robot radius in inches, minus 0.5. For example, a radius
         ' that converts to 9 inches gives 32 - 9 - 0.5 = 22.5.
-        byteNoGoNearWallSpaceThreshold = (32 - ftnMapUnitsToInches(sngBotRadius)) - 0.5
+        byteNoGoNearWallSpaceThreshold = (constMaxBufferSpaceCost - ftnMapUnitsToInches(sngBotRadius)) - 0.5
         tbpBotPose = objSettings.xml_tbpBotPose
         ' Only indices 1 to 14 are copied; index 0 of trfRangeFinders is never loaded. Each element
         ' is copied whole into the existing array instead of replacing the array, so the global
         ' array keeps its own size.
         For intCount = 1 To 14
-            trfRangeFinders(intCount) = CType(objSettings.xml_trfRangeFinders(intCount), typeRangeFinder)
+            trfRangeFinders(intCount) = objSettings.xml_trfRangeFinders(intCount)
         Next
         ' The loop runs to the live array's bound, not the file's. Any index the file lacks raises
         ' an error, which is skipped, so that entry keeps its current value.

@@ -117,22 +117,22 @@ Public Module modUtilities
     ''' <summary>
     ''' This function converts a distance in inches or cm to map units.
     ''' </summary>
-    Public Function ftnInchesToMapUnits(ByVal sngDistanceInMapUnits As Single) As Single
+    Public Function ftnInchesToMapUnits(ByVal sngDistanceInInches As Single) As Single
         On Error Resume Next
         ' The argument is in inches. In cm mode, 10 inches becomes 25.4 map units.
         If strUnits = "cm" Then
-            ftnInchesToMapUnits = sngDistanceInMapUnits * 2.54
+            ftnInchesToMapUnits = sngDistanceInInches * 2.54
         Else
-            ftnInchesToMapUnits = sngDistanceInMapUnits
+            ftnInchesToMapUnits = sngDistanceInInches
         End If
     End Function
-    Public Function ftnCmToMapUnits(ByVal sngDistanceInMapUnits As Single) As Single
+    Public Function ftnCmToMapUnits(ByVal sngDistanceInCm As Single) As Single
         On Error Resume Next
         ' The argument is in centimetres. In inch mode, 25.4 cm becomes 10 map units.
         If strUnits = "cm" Then
-            ftnCmToMapUnits = sngDistanceInMapUnits
+            ftnCmToMapUnits = sngDistanceInCm
         Else
-            ftnCmToMapUnits = sngDistanceInMapUnits / 2.54
+            ftnCmToMapUnits = sngDistanceInCm / 2.54
         End If
     End Function
     ''' <summary>
@@ -212,7 +212,7 @@ Public Module modUtilities
         ' For example, 350 and 10 differ by 20.
         If Abs(ftnConvertTo180(ftnConvertTo360(intAngle1) - ftnConvertTo360(intAngle2))) <= intMaxDifference _
             Then Return True
-        If Abs(ftnConvertTo180(CType(Abs(ftnConvertTo180(intAngle1)), Int16) - ftnConvertTo180(CType(intAngle2, Int16)))) <= intMaxDifference _
+        If Abs(ftnConvertTo180(Abs(ftnConvertTo180(intAngle1)) - ftnConvertTo180(intAngle2))) <= intMaxDifference _
             Then Return True
         Return False
 
@@ -262,8 +262,8 @@ Public Module modUtilities
             ' The arctangent of the absolute slope gives a 0..90 angle, which is then mirrored
             ' into the right quadrant. Map Y points down, so a P2 above P1 gives 0..180. For
             ' example, P2 one cell left and one cell up gives 135.
-            ftnP1ToP2Angle = ftnRadianToDegree(Atan(Abs(CType(tmcP1.Y - tmcP2.Y, Int16)) _
-                    / Abs(CType(tmcP1.X - tmcP2.X, Int16))))
+            ftnP1ToP2Angle = ftnRadianToDegree(Atan(Abs(tmcP1.Y - tmcP2.Y) _
+                    / Abs(tmcP1.X - tmcP2.X)))
             If tmcP1.X > tmcP2.X Then
                 ftnP1ToP2Angle = 180 - ftnP1ToP2Angle
             End If
@@ -321,9 +321,9 @@ Public Module modUtilities
         ftnDegreeToRadian = CSng(sngDegress / 57.29578)
 
     End Function
-    Public Function ftnRadianToDegree(ByVal sngDegress As Single) As Single
+    Public Function ftnRadianToDegree(ByVal sngRadians As Single) As Single
 
-        ftnRadianToDegree = CSng(sngDegress * 57.29578)
+        ftnRadianToDegree = CSng(sngRadians * 57.29578)
 
     End Function
     ''' <summary>
@@ -589,7 +589,7 @@ Public Module modUtilities
         ' makes Sqrt return NaN.
         If tlmLandMark.intLandMarkHeight <> 0 Then
             ftnRangeCorrectForHeight = CSng(Sqrt(tirLandMark.Range * tirLandMark.Range _
-                    - CShort(tlmLandMark.intLandMarkHeight * tlmLandMark.intLandMarkHeight)))
+                    - tlmLandMark.intLandMarkHeight * tlmLandMark.intLandMarkHeight))
         End If
 
     End Function
