@@ -74,7 +74,7 @@ Module modBotMovementControl
         sngMoveDistanceOrAngle = 0.0!
 
         ' A third turn in a row is replaced by a 2-inch forward move, which resets the counter.
-        If boolRestrictConsecutiveTurns And intConsecutiveTurnCounter >= 2 Then
+        If boolRestrictConsecutiveTurns And intConsecutiveTurnCounter >= constMaxTurnsWithLocalization Then
             strTypeOfMove = "Fwd"
             frmDebug.subWriteLogs(Color.Red, Now & " *********** Too many consecutive Turns - Moving forward instead ***************************")
             Return ftnBotFwd(tbpEstimatedPose, ftnInchesToMapUnits(2))
@@ -237,7 +237,7 @@ Module modBotMovementControl
                 ftnPostMovement.LocationUncertainty = tbpStartingBotpose.LocationUncertainty
                 ftnPostMovement.OrientationUncertainty = tbpStartingBotpose.OrientationUncertainty
 
-                If intPathArray(tbpEstimatedPose.Location.X, tbpEstimatedPose.Location.Y) < 4096 Then
+                If intPathArray(tbpEstimatedPose.Location.X, tbpEstimatedPose.Location.Y) < constDestinationCost Then
                     If boolSlam Then
                         ftnFindSlamPath()
                     Else
@@ -275,7 +275,7 @@ Module modBotMovementControl
             ftnPostMovement = ftnLostRecoveryTop(ftnPostMovement)
 
 
-            If intPathArray(ftnPostMovement.Location.X, ftnPostMovement.Location.Y) < 4096 Then
+            If intPathArray(ftnPostMovement.Location.X, ftnPostMovement.Location.Y) < constDestinationCost Then
                 subGeneratePathMatrix()
             End If
             ftnFindPathToDestination(tmcDestination, ftnPostMovement.Location)
@@ -378,7 +378,7 @@ Module modBotMovementControl
         Else
             ' After more than two consecutive turns, every check is skipped and the counter still
             ' advances.
-            If intConsecutiveTurnCounter > 2 Then GoTo Terminate
+            If intConsecutiveTurnCounter > constMaxTurnsWithLocalization Then GoTo Terminate
             If intMovementsSinceLocalization > 2 Then
                 boolLocalizationNeeded = True
             ElseIf Not boolPoseConfirmedAfterCollision Then

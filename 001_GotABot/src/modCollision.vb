@@ -220,11 +220,11 @@ Module modCollision
         Dim tbpDeadReckoningPose As typeBotPose
         tbpDeadReckoningPose = ftnLocalize_Top(tbpBotPose)
         tbpBotPose = tbpDeadReckoningPose
-        Dim boolChanged As Boolean = False
+        Dim boolValidLocation As Boolean = False
         ' Outside SLAM, the location is offset a quarter of the bot diameter along
         ' sngCollisionAngle.
         If Not boolSlam Then tbpDeadReckoningPose.Location = ftnLocationFromBot(sngCollisionAngle, sngBotDiameter / 4) 'Step away from obstacle that caused likely collision.
-        tbpDeadReckoningPose = ftnValidatePose(tbpDeadReckoningPose, tbpBotPose, boolChanged)
+        tbpDeadReckoningPose = ftnValidatePose(tbpDeadReckoningPose, tbpBotPose, boolValidLocation)
         If sngCollisionAngle <> 180 Then
             ' The heading is nudged by a fifth of the collision angle, for example 18 degrees for
             ' a side hit at 90. A rear hit leaves it unchanged.

@@ -55,15 +55,15 @@ Module modDriveToDestination
     ''' </summary>
     Public Sub subDriveToDestinationLoop(ByVal tmcDestination As typeMapCoordinate)
         On Error Resume Next
-        Dim boolJustTurned As Boolean = False
+        Dim boolNearWall As Boolean = False
         Dim boolPathStillClear As Boolean = True
         Do While ftnDistanceBetweenLocations(tbpBotPose.Location, tmcDestination) > sngBotDiameter / 3 And Not boolStop And boolPathStillClear And Not boolShutDown And Not (boolSlam And (byteSlamRawMapArray(tmcDestination.X, tmcDestination.Y) <> 127 Or boolSlamCollision))
             subCheckForPause()
             If Not (GotABotClass.InvokeRequired) Then GotABotClass.StatusDriving.ForeColor = System.Drawing.Color.Black
             ' The pose before the move is kept so ftnPostMovement can compare against it.
             Dim tbpLastPose As typeBotPose = tbpBotPose
-            Dim tmcTurnStep As typeMapCoordinate = ftnFindTurnLocation(tbpBotPose.Location, boolJustTurned)
-            tbpBotPose = ftnControlDriving(tbpBotPose, tmcTurnStep, strTypeOfMove, boolJustTurned)
+            Dim tmcTurnStep As typeMapCoordinate = ftnFindTurnLocation(tbpBotPose.Location, boolNearWall)
+            tbpBotPose = ftnControlDriving(tbpBotPose, tmcTurnStep, strTypeOfMove, boolNearWall)
             tbpBotPose = ftnPostMovement(tbpBotPose, strTypeOfMove, tbpLastPose)
             subDoEventsIfMainThread()
             ' Re-confirms the pose that ftnCheckForCollision marked unconfirmed.

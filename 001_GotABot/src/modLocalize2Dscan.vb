@@ -36,7 +36,7 @@ Module modLocalize2Dscan
         ' Otherwise the estimate is returned unchanged, with factor 0 and the good flag False.
         If classGotAKinectClient.Connected = True And Not boolStop And Not boolSimulatedMovement And Not boolLookAtMe Then
             Dim strSensorStatus As String = strStatusDriving
-            Dim boolBadKinectScan As Boolean = False
+            Dim boolGoodKinectScan As Boolean = False
             Call subDoEventsIfMainThread()
             Dim dteTimeOut As Date = Now.AddMilliseconds(2000)
             ' This waits up to 2 s for another localization to finish, processing messages
@@ -50,10 +50,10 @@ Module modLocalize2Dscan
                 Call frmDebug.subWriteLogs(Color.Green, "  ftnLocalizeFrom2DScan_Top TimeOut ")
             Else
                 bool2DScanLocalizationInProgress = True
-                tbpRawScanPose = ftn2dLocalize(tbpEstimatedPose, boolBadKinectScan, sngCorrelationFactor)
+                tbpRawScanPose = ftn2dLocalize(tbpEstimatedPose, boolGoodKinectScan, sngCorrelationFactor)
                 ' The flag is True only when the match passed ftn2dLocalize's threshold. When it
                 ' is False the estimate is kept and boolGood2DLocalization stays False.
-                If Not boolBadKinectScan Then
+                If Not boolGoodKinectScan Then
                     ftnLocalizeFrom2DScan_Top = tbpEstimatedPose
                     'Do Nothing
                 Else
@@ -236,7 +236,7 @@ Module modLocalize2Dscan
 
         Dim intAngleDelta As Int16 = ftnMaxValue(intStep / 2, 1)
 
-        Dim intIncrement As Int16 = 0
+        Dim intValidVectorCounter As Int16 = 0
         intValidVectorCounterBest = 0
 
         tbpBestPose = tbpEstimatedPose
@@ -253,7 +253,7 @@ Module modLocalize2Dscan
 
         ' The unmoved estimate, scored with the full check, is the baseline; a candidate replaces
         ' it only by scoring strictly higher.
-        sngCorrelationFactorBest = ftnScanToMapCorrelation(tbpEstimatedPose, sngStdDeviationNull, intIncrement, False)
+        sngCorrelationFactorBest = ftnScanToMapCorrelation(tbpEstimatedPose, sngStdDeviationNull, intValidVectorCounter, False)
         For intX = intLowerXLimit To intUpperXLimit Step intStep
             For intY = intLowerYLimit To intUpperYLimit Step intStep
                 tbpNextPose.Location = ftnConvertToTMC(intX, intY)
@@ -263,18 +263,18 @@ Module modLocalize2Dscan
                         tbpNextPose.Orientation = intOrientation
                         ' The full check runs only when the quick score already beats the best,
                         ' and its own score must beat it again.
-                        sngCorrelationFactor = ftnScanToMapCorrelation(tbpNextPose, sngStdDeviationNull, intIncrement, True)
+                        sngCorrelationFactor = ftnScanToMapCorrelation(tbpNextPose, sngStdDeviationNull, intValidVectorCounter, True)
                         If sngCorrelationFactor > sngCorrelationFactorBest Then
-                            sngCorrelationFactor = ftnScanToMapCorrelation(tbpNextPose, sngStdDeviationNull, intIncrement, False)
+                            sngCorrelationFactor = ftnScanToMapCorrelation(tbpNextPose, sngStdDeviationNull, intValidVectorCounter, False)
                             If sngCorrelationFactor > sngCorrelationFactorBest Then
                                 tbpBestPose = tbpNextPose
                                 tbpBestPose = ftnPoseUncertaintyFrom2DScan(tbpBestPose, sngCorrelationFactor, sngStdDeviationNull)
                                 sngCorrelationFactorBest = sngCorrelationFactor
                             End If
                         End If
-                        ' intIncrement holds the valid count from whichever check ran last for
+                        ' intValidVectorCounter holds the valid count from whichever check ran last for
                         ' this candidate.
-                        If intIncrement > intValidVectorCounterBest Then intValidVectorCounterBest = intIncrement
+                        If intValidVectorCounter > intValidVectorCounterBest Then intValidVectorCounterBest = intValidVectorCounter
                     Next intOrientation
                 End If
             Next intY

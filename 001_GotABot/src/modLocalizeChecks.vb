@@ -26,17 +26,14 @@ Module modLocalizeChecks
     ''' </summary>
     Function ftnLocationOKForLM(ByVal tmcPossibleLocation As typeMapCoordinate, ByVal tlmLandMark As typeLandMark, ByVal tbpReferencePose As typeBotPose) As Boolean
         ' On Error Resume Next
-        Dim blnResult As Boolean
         tmcPossibleLocation = ftnCheckMapArrayLimits(tmcPossibleLocation)
         If ftnLocationWithinPose(tmcPossibleLocation, tbpReferencePose) And _
             Not boolOccupiedCell(tmcPossibleLocation.X, tmcPossibleLocation.Y) And _
             ftnLocationWithinLMValidRegion(tmcPossibleLocation, tlmLandMark) _
             Then
-            blnResult = True
-            Return blnResult
+            Return True
         End If
-        blnResult = False
-        Return blnResult
+        Return False
     End Function
     ''' <summary>
     ''' Checks run in order and the first failure wins. On failure the reference pose is returned
@@ -106,12 +103,12 @@ Module modLocalizeChecks
     ''' Same overlap test as ftnBotWithinLMValidRegion, but for any given pose instead of
     ''' tbpBotPose.
     ''' </summary>
-    Function ftnPoseWithinLMValidRegion(ByVal tmcPossiblePose As typeBotPose, ByVal LandMark As typeLandMark) As Boolean
+    Function ftnPoseWithinLMValidRegion(ByVal tbpPossiblePose As typeBotPose, ByVal LandMark As typeLandMark) As Boolean
         ' On Error Resume Next
-        If tmcPossiblePose.Location.X + tmcPossiblePose.LocationUncertainty.X >= LandMark.LandMarkValidRegion.X And _
-            tmcPossiblePose.Location.X - tmcPossiblePose.LocationUncertainty.X <= LandMark.LandMarkValidRegion.X + LandMark.LandMarkValidRegion.Width And _
-            tmcPossiblePose.Location.Y + tmcPossiblePose.LocationUncertainty.Y >= LandMark.LandMarkValidRegion.Y And _
-            tmcPossiblePose.Location.Y - tmcPossiblePose.LocationUncertainty.Y <= LandMark.LandMarkValidRegion.Y + LandMark.LandMarkValidRegion.Height Then
+        If tbpPossiblePose.Location.X + tbpPossiblePose.LocationUncertainty.X >= LandMark.LandMarkValidRegion.X And _
+            tbpPossiblePose.Location.X - tbpPossiblePose.LocationUncertainty.X <= LandMark.LandMarkValidRegion.X + LandMark.LandMarkValidRegion.Width And _
+            tbpPossiblePose.Location.Y + tbpPossiblePose.LocationUncertainty.Y >= LandMark.LandMarkValidRegion.Y And _
+            tbpPossiblePose.Location.Y - tbpPossiblePose.LocationUncertainty.Y <= LandMark.LandMarkValidRegion.Y + LandMark.LandMarkValidRegion.Height Then
             Return True
         End If
         Return False
@@ -177,7 +174,7 @@ Module modLocalizeChecks
         Dim bytGridValue As Byte
         bytGridValue = byteNavigationMap(tmcPossibleLocation.X, tmcPossibleLocation.Y)
         If bytGridValue >= byteNoGoNearWallSpaceThreshold And _
-            bytGridValue <= 32 Or _
+            bytGridValue <= constMaxBufferSpaceCost Or _
             bytGridValue = 255 _
             Then Return True
         Return False

@@ -34,7 +34,7 @@ Module modLocalizeLost
         ' In SLAM mode the bot is never treated as lost.
         If Not boolSlam Then
             If ftnPoseUncertaintyFactor(tbpEstimatedPose) > 1200 Or tbpEstimatedPose.OrientationUncertainty > 40 Or _
-                ftnMapUnitsToInches(CShort(tbpEstimatedPose.LocationUncertainty.X + tbpEstimatedPose.LocationUncertainty.Y)) * sngGridSize > 40 Then
+                ftnMapUnitsToInches(tbpEstimatedPose.LocationUncertainty.X + tbpEstimatedPose.LocationUncertainty.Y) * sngGridSize > 40 Then
                 blnLost = True
             Else
                 blnLost = False

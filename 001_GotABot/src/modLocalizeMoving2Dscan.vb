@@ -55,8 +55,8 @@ Public Module modLocalizeMoving2Dscan
             Dim tbpDRPose As typeBotPose
             Dim tbpVerifyPose As typeBotPose
             Dim tbp2dScanPose As typeBotPose
-            Dim tmcStartingCoordinate As typeMapCoordinate
-            Dim sngStartingOrientation As Single
+            Dim tmcEndOfMoveCoordinate As typeMapCoordinate
+            Dim sngEndOfTurnOrientation As Single
             Dim strDebugMessage As String = ""
 
             ' boolShutDown is the only way out. Each branch below sleeps, so the loop never spins
@@ -96,10 +96,10 @@ Public Module modLocalizeMoving2Dscan
 
                                 If strTypeOfMove = "Fwd" Then
 
-                                    tmcStartingCoordinate = ftnLocationFromLocation(tbpStartingPose.Location, tbpDRPose.Orientation, sngMoveDistanceOrAngle)
+                                    tmcEndOfMoveCoordinate = ftnLocationFromLocation(tbpStartingPose.Location, tbpDRPose.Orientation, sngMoveDistanceOrAngle)
                                     ' A scan localization runs only after the DR location is more
                                     ' than sngScanRadius from this projected point.
-                                    If ftnDistanceBetweenLocations(tmcStartingCoordinate, tbpDRPose.Location) > sngScanRadius Then
+                                    If ftnDistanceBetweenLocations(tmcEndOfMoveCoordinate, tbpDRPose.Location) > sngScanRadius Then
 
                                         'The Bot has moved far enough for a scan-localization to be performed.
 
@@ -131,11 +131,11 @@ Public Module modLocalizeMoving2Dscan
 
                                     'See if the DR Pose is within 10-degrees of the angle computed when the move was initiated.
                                     'If it is not then the Bot has moved enough for a scan-localization to be performed.
-                                    sngStartingOrientation = ftnConvertTo180(tbpStartingPose.Orientation + sngMoveDistanceOrAngle)
+                                    sngEndOfTurnOrientation = ftnConvertTo180(tbpStartingPose.Orientation + sngMoveDistanceOrAngle)
                                     ' Wrapping the difference keeps a crossing of the ±180 seam
                                     ' from looking large. For 175 and -175 the raw difference of
                                     ' 350 wraps to -10, whose absolute value is 10.
-                                    If Abs(ftnConvertTo180(tbpDRPose.Orientation - sngStartingOrientation)) > 10 Then
+                                    If Abs(ftnConvertTo180(tbpDRPose.Orientation - sngEndOfTurnOrientation)) > 10 Then
                                         '2D Vector Scan
                                         tbpDRPose.OrientationUncertainty = tbpDRPose.OrientationUncertainty + 50
 

@@ -73,7 +73,7 @@ Module modLocalizeMovingVisual
                             intLocalizationsWhileMoving += 1
                         Else
                             'Adjust the BotPose by the Move Since the Move was Initiated.
-                            tbpBotSavedPose = ftnLocalizeUsingDeadReckoning(tbpBotSavedPose, 0.9)
+                            tbpBotSavedPose = ftnLocalizeUsingDeadReckoning(tbpBotSavedPose, constVisualProcessingDelay)
                         End If
 
                     Else
@@ -169,7 +169,7 @@ Module modLocalizeMovingVisual
             boolValidLocation = False
 
             'Localize the Bot using Dead Reckoning.
-            tbpDRPose = ftnLocalizeUsingDeadReckoning(tbpPose, 0.9)
+            tbpDRPose = ftnLocalizeUsingDeadReckoning(tbpPose, constVisualProcessingDelay)
 
             ' The camera range must exceed 15 inches and the start-to-landmark distance must
             ' exceed 10 inches. Otherwise the DR pose is returned as not valid.
@@ -217,7 +217,7 @@ Module modLocalizeMovingVisual
                     ' orientation of 90 moves the pose toward smaller Y. Dividing by sngGridSize
                     ' below converts the offsets to grid cells.
                     intNewX = CInt(sngTriangleSideC * Cos(ftnDegreeToRadian(tbpBotPose.Orientation)))
-                    intNewY = CInt(sngTriangleSideC * Sin(ftnDegreeToRadian(CShort(-tbpBotPose.Orientation))))
+                    intNewY = CInt(sngTriangleSideC * Sin(ftnDegreeToRadian(-tbpBotPose.Orientation)))
 
                     'Move the pose along the Bot's orientation and keep it inside the map.
                     ftnFindPoseWhileMovingFwd.Location.X = CShort(ftnFindPoseWhileMovingFwd.Location.X + intNewX / sngGridSize)
@@ -287,7 +287,7 @@ Module modLocalizeMovingVisual
             'Localizes the Bot using the LandMark bearing when turning.
 
             Dim booltemp As Boolean = boolShowMore
-            ftnFindPoseWhileTurning = ftnLocalizeUsingDeadReckoning(tbpPose, 0.9)
+            ftnFindPoseWhileTurning = ftnLocalizeUsingDeadReckoning(tbpPose, constVisualProcessingDelay)
             Dim intTurnDrift As Integer
             Dim tbpDRPose As typeBotPose = ftnFindPoseWhileTurning
 

@@ -226,7 +226,7 @@ Module modLocalizeMultipleLM
         End If
     End Sub
 #End Region
-#Region "Public Function ftnRollingAverage( intCurrentNumber data, intRollingAverage As Integer,"
+#Region "Public Function ftnRollingAverage(..."
     ''' <summary>
     ''' The count includes the new value. With an old average of 10 over 3 values and a new value of
     ''' 14, the count is 4, giving (10 * 3 + 14) / 4 = 11. CInt rounds the result to a whole number.
@@ -390,16 +390,16 @@ Module modLocalizeMultipleLM
         ' RETURNS:
         '  ftnPoseFromMultipleLM_Search - returns tbpReferencePose if no valid location was found.
         Dim tbpBotPoseEstimate As typeBotPose ' where we think the bot is based on image recognition.
-        Dim intMinX As Integer
-        Dim intMinY As Integer
-        Dim intMaxX As Integer
-        Dim intMaxY As Integer
+        Dim intHighestX As Integer
+        Dim intHighestY As Integer
+        Dim intLowestX As Integer
+        Dim intLowestY As Integer
         Dim tlmLandMark1 As typeLandMark
         Dim tlmLandMark2 As typeLandMark
         Dim intIndex As Single
-        Dim sngAngleToRecognizedLM1 As Single
+        Dim sngAngleFromLM1ToBot As Single
         Dim tmcCandidateLocation As typeMapCoordinate
-        Dim intMinOrientation As Single, intMaxOrientation As Single
+        Dim sngHighestOrientation As Single, sngLowestOrientation As Single
 
         tlmLandMark1 = tlmLandMarkArray(tirMostRecognizedLandMark1.intNumber)
         tlmLandMark2 = tlmLandMarkArray(tirMostRecognizedLandMark2.intNumber)
@@ -407,19 +407,19 @@ Module modLocalizeMultipleLM
         tbpBotPoseEstimate = tbpReferencePose
         subDoEventsIfMainThread()
 
-        intMinX = 0
-        intMinY = 0
-        intMaxX = 50000
-        intMaxY = 50000
+        intHighestX = 0
+        intHighestY = 0
+        intLowestX = 50000
+        intLowestY = 50000
 
         If ftnOrientationPointsRight(tbpReferencePose.Orientation) Then
-            intMaxOrientation = ftnConvertTo180(CShort(tbpReferencePose.Orientation + tbpReferencePose.OrientationUncertainty))
-            intMinOrientation = ftnConvertTo180(CShort(tbpReferencePose.Orientation - tbpReferencePose.OrientationUncertainty))
+            sngLowestOrientation = ftnConvertTo180(tbpReferencePose.Orientation + tbpReferencePose.OrientationUncertainty)
+            sngHighestOrientation = ftnConvertTo180(tbpReferencePose.Orientation - tbpReferencePose.OrientationUncertainty)
             For intIndex = ftnConvertTo180(tbpReferencePose.Orientation) - tbpReferencePose.OrientationUncertainty _
             To ftnConvertTo180(tbpReferencePose.Orientation) + tbpReferencePose.OrientationUncertainty
-                sngAngleToRecognizedLM1 = ftnLMtoBotAngle(tirMostRecognizedLandMark1, ftnConvertTo360(intIndex))
+                sngAngleFromLM1ToBot = ftnLMtoBotAngle(tirMostRecognizedLandMark1, ftnConvertTo360(intIndex))
                 tmcCandidateLocation = ftnLocationFromLocation(tlmLandMark1.LandMarkLocation, _
-                                                               sngAngleToRecognizedLM1, _
+                                                               sngAngleFromLM1ToBot, _
                                                                tirMostRecognizedLandMark1.Range)
                 If ftnLocationWithinPose(tmcCandidateLocation, tbpReferencePose) _
                 And ftnCheckMultipleLmAngle(tirMostRecognizedLandMark1, tirMostRecognizedLandMark2, tmcCandidateLocation, sngLM1ToLM2Angle) _
@@ -427,28 +427,28 @@ Module modLocalizeMultipleLM
                 Then
                     boolValidLocation = True
                     subDrawSmallPurpleCircle(tmcCandidateLocation)
-                    If ftnConvertTo360(intIndex) < intMaxOrientation Then intMaxOrientation = intIndex
-                    If ftnConvertTo360(intIndex) > intMinOrientation Then intMinOrientation = intIndex
+                    If ftnConvertTo360(intIndex) < sngLowestOrientation Then sngLowestOrientation = intIndex
+                    If ftnConvertTo360(intIndex) > sngHighestOrientation Then sngHighestOrientation = intIndex
 
                     ' A candidate on a cell valued 255 still narrows the orientation range but
                     ' does not widen the location spread.
                     If byteNavigationMap(tmcCandidateLocation.X, _
                                          tmcCandidateLocation.Y) <> 255 Then
-                        If tmcCandidateLocation.X > intMinX Then intMinX = tmcCandidateLocation.X
-                        If tmcCandidateLocation.Y > intMinY Then intMinY = tmcCandidateLocation.Y
-                        If tmcCandidateLocation.X < intMaxX Then intMaxX = tmcCandidateLocation.X
-                        If tmcCandidateLocation.Y < intMaxY Then intMaxY = tmcCandidateLocation.Y
+                        If tmcCandidateLocation.X > intHighestX Then intHighestX = tmcCandidateLocation.X
+                        If tmcCandidateLocation.Y > intHighestY Then intHighestY = tmcCandidateLocation.Y
+                        If tmcCandidateLocation.X < intLowestX Then intLowestX = tmcCandidateLocation.X
+                        If tmcCandidateLocation.Y < intLowestY Then intLowestY = tmcCandidateLocation.Y
                     End If
                 End If
             Next
         Else
-            intMaxOrientation = ftnConvertTo360(CShort(tbpReferencePose.Orientation + tbpReferencePose.OrientationUncertainty))
-            intMinOrientation = ftnConvertTo360(CShort(tbpReferencePose.Orientation - tbpReferencePose.OrientationUncertainty))
+            sngLowestOrientation = ftnConvertTo360(tbpReferencePose.Orientation + tbpReferencePose.OrientationUncertainty)
+            sngHighestOrientation = ftnConvertTo360(tbpReferencePose.Orientation - tbpReferencePose.OrientationUncertainty)
             For intIndex = tbpReferencePose.Orientation - tbpReferencePose.OrientationUncertainty _
             To tbpReferencePose.Orientation + tbpReferencePose.OrientationUncertainty
-                sngAngleToRecognizedLM1 = ftnLMtoBotAngle(tirMostRecognizedLandMark1, intIndex)
+                sngAngleFromLM1ToBot = ftnLMtoBotAngle(tirMostRecognizedLandMark1, intIndex)
                 tmcCandidateLocation = ftnLocationFromLocation(tlmLandMark1.LandMarkLocation, _
-                                                               sngAngleToRecognizedLM1, _
+                                                               sngAngleFromLM1ToBot, _
                                                                tirMostRecognizedLandMark1.Range)
                 If ftnLocationWithinPose(tmcCandidateLocation, tbpReferencePose) _
                 And ftnCheckMultipleLmAngle(tirMostRecognizedLandMark1, tirMostRecognizedLandMark2, tmcCandidateLocation, sngLM1ToLM2Angle) _
@@ -456,16 +456,16 @@ Module modLocalizeMultipleLM
                 Then
                     boolValidLocation = True
                     subDrawSmallPurpleCircle(tmcCandidateLocation)
-                    If intIndex < intMaxOrientation Then intMaxOrientation = intIndex
-                    If intIndex > intMinOrientation Then intMinOrientation = intIndex
+                    If intIndex < sngLowestOrientation Then sngLowestOrientation = intIndex
+                    If intIndex > sngHighestOrientation Then sngHighestOrientation = intIndex
                     ' An occupied cell is excluded from the location spread in the same way, while
                     ' its orientation still counts.
                     If Not boolOccupiedCell(tmcCandidateLocation.X, _
                                             tmcCandidateLocation.Y) Then
-                        If tmcCandidateLocation.X > intMinX Then intMinX = tmcCandidateLocation.X
-                        If tmcCandidateLocation.Y > intMinY Then intMinY = tmcCandidateLocation.Y
-                        If tmcCandidateLocation.X < intMaxX Then intMaxX = tmcCandidateLocation.X
-                        If tmcCandidateLocation.Y < intMaxY Then intMaxY = tmcCandidateLocation.Y
+                        If tmcCandidateLocation.X > intHighestX Then intHighestX = tmcCandidateLocation.X
+                        If tmcCandidateLocation.Y > intHighestY Then intHighestY = tmcCandidateLocation.Y
+                        If tmcCandidateLocation.X < intLowestX Then intLowestX = tmcCandidateLocation.X
+                        If tmcCandidateLocation.Y < intLowestY Then intLowestY = tmcCandidateLocation.Y
                     End If
                 End If
             Next
@@ -475,22 +475,22 @@ Module modLocalizeMultipleLM
         ' uncertainty. Accepted headings from 80 to 100 give an uncertainty of 10 and a heading of
         ' 90.
         If boolValidLocation Then
-            tbpBotPoseEstimate.OrientationUncertainty = CShort(Math.Abs(intMinOrientation - intMaxOrientation) / 2)
-            tbpBotPoseEstimate.Orientation = CShort(ftnConvertTo360(intMaxOrientation + _
+            tbpBotPoseEstimate.OrientationUncertainty = CShort(Math.Abs(sngHighestOrientation - sngLowestOrientation) / 2)
+            tbpBotPoseEstimate.Orientation = CShort(ftnConvertTo360(sngLowestOrientation + _
                                                                     tbpBotPoseEstimate.OrientationUncertainty))
             If tbpBotPoseEstimate.OrientationUncertainty > 20 Then
                 tbpBotPoseEstimate.OrientationUncertainty = 20
             End If
             ' Location uncertainty is half the spread of accepted candidates that are not on
             ' blocked cells. X values from 40 to 50 give 5.
-            tbpBotPoseEstimate.LocationUncertainty.X = CShort((intMinX - intMaxX) / 2)
-            tbpBotPoseEstimate.LocationUncertainty.Y = CShort((intMinY - intMaxY) / 2)
+            tbpBotPoseEstimate.LocationUncertainty.X = CShort((intHighestX - intLowestX) / 2)
+            tbpBotPoseEstimate.LocationUncertainty.Y = CShort((intHighestY - intLowestY) / 2)
             tbpBotPoseEstimate = ftnMinPoseUncertainty(tbpBotPoseEstimate)
             ' The location is recomputed from LM1 at the chosen heading so that it matches the
             ' reported orientation rather than one particular candidate.
-            sngAngleToRecognizedLM1 = ftnLMtoBotAngle(tirMostRecognizedLandMark1, tbpBotPoseEstimate.Orientation)
+            sngAngleFromLM1ToBot = ftnLMtoBotAngle(tirMostRecognizedLandMark1, tbpBotPoseEstimate.Orientation)
             tbpBotPoseEstimate.Location = ftnLocationFromLocation(tlmLandMark1.LandMarkLocation, _
-                                                                  sngAngleToRecognizedLM1, _
+                                                                  sngAngleFromLM1ToBot, _
                                                                   tirMostRecognizedLandMark1.Range)
             tbpBotPoseEstimate = ftnValidatePose(tbpBotPoseEstimate, tbpReferencePose, boolValidLocation)
         End If

@@ -93,8 +93,8 @@ Module modLocalizeOdometry
 
             End If
             ' A failed reading gives 9999 in both coordinates, not the previous reading.
-            tmcOdometry.X = CShort(9999) ' to show something went wrong.
-            tmcOdometry.Y = CShort(9999) ' to show something went wrong.
+            tmcOdometry.X = 9999 ' to show something went wrong.
+            tmcOdometry.Y = 9999 ' to show something went wrong.
         End If
         If boolDebugOdometry Then subWait(50) ' conditional wait so you can read the debug information.
 

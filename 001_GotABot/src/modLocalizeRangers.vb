@@ -131,7 +131,7 @@ Module modLocalizeRangers
         Dim tbpRangerLocation As typeBotPose = tbpCandidatePose
 
         Dim shtRangerNumber As Short = 0
-        Dim shtRangerReferenceNumber As Short = 0
+        Dim shtPosesAveraged As Short = 0
 
         For shtRangerNumber = 1 To intHighestEnabledRangerNumber
 
@@ -142,12 +142,12 @@ Module modLocalizeRangers
                 ' A reading under 16 inches usually also passes the max-range test below, so it is
                 ' passed to ftnFindAvgPose twice.
                 If trfRangeFinders(shtRangerNumber).sngRange < ftnInchesToMapUnits(16) Then
-                    ftnAveragePoseOfAverages = ftnFindAvgPose(tbpCandidatePose, tbpRangerLocation, shtRangerReferenceNumber)
+                    ftnAveragePoseOfAverages = ftnFindAvgPose(tbpCandidatePose, tbpRangerLocation, shtPosesAveraged)
 
                 End If
 
                 If trfRangeFinders(shtRangerNumber).sngRange < ftnCmToMapUnits(trfRangeFinders(shtRangerNumber).sngMaxRange - 0.1) Then
-                    ftnAveragePoseOfAverages = ftnFindAvgPose(tbpCandidatePose, tbpRangerLocation, shtRangerReferenceNumber)
+                    ftnAveragePoseOfAverages = ftnFindAvgPose(tbpCandidatePose, tbpRangerLocation, shtPosesAveraged)
                 End If
 
             End If
@@ -233,7 +233,6 @@ Module modLocalizeRangers
         ftnFindAverageRangeLocation = tbpReferencePose.Location
 
         Dim tbpPossiblePose As typeBotPose = tbpReferencePose
-        Dim trvRangeVector As typeRangeVector = trvRangeVectorFromBotCenter
 
         shtMatchCount = 0
 
@@ -279,15 +278,12 @@ Module modLocalizeRangers
 
         Dim mclPointOnRangeVector As typeMapCoordinate 'Point along line from location of possible pose to location of range finder
         Dim mclRangeEndPoint As typeMapCoordinate 'End of range from location of possible pose 
-        Dim trvTempVector As typeRangeVector = trvRangeVector
-
-        trvTempVector.sngRange = trvRangeVector.sngRange
 
         ' The beam angle is relative to the bot, so the pose heading is added and the sum is
         ' normalized to 0-360.
         mclRangeEndPoint = ftnLocationFromLocation(tbpPossiblePose.Location,
-                                                   ftnConvertTo360(trvTempVector.sngAngle + tbpPossiblePose.Orientation),
-                                                   trvTempVector.sngRange)
+                                                   ftnConvertTo360(trvRangeVector.sngAngle + tbpPossiblePose.Orientation),
+                                                   trvRangeVector.sngRange)
 
         If boolCheckForWallAtEnd Then
             If Not boolOccupiedCell(mclRangeEndPoint.X, mclRangeEndPoint.Y) Then ftnRangeVectoMatchesMap = False
@@ -296,7 +292,7 @@ Module modLocalizeRangers
         If ftnRangeVectoMatchesMap Then
             ' The walk starts one bot radius out, so cells under the bot body are not tested.
             mclPointOnRangeVector = ftnLocationFromLocation(tbpPossiblePose.Location,
-                                                            ftnConvertTo360(trvTempVector.sngAngle +
+                                                            ftnConvertTo360(trvRangeVector.sngAngle +
                                                                             tbpPossiblePose.Orientation), sngBotRadius)
 
             'Check for other walls in postulated pose pointing towards range finder to endpoint

@@ -32,7 +32,7 @@ Module modLocalizeTop
         Dim shtNumberOfReadings As Short = 0
         Dim tbpNewestReliablePose As typeBotPose
 
-        Dim sngUncertaintyFactor As Single = 0
+        Dim sngCorrelationFactor As Single = 0
         Dim boolPoseGood As Boolean
 
         strStatusDriving = intDrivingSequenceNumber & ":  Localize = "
@@ -44,7 +44,7 @@ Module modLocalizeTop
                                                      tbpReferencePose,
                                                      boolBotIsMoving,
                                                      boolGoodLocalization2DScan,
-                                                     sngUncertaintyFactor,
+                                                     sngCorrelationFactor,
                                                      tbpNewestReliablePose)
 
         ' Visual landmarks are tried only when the scan failed or its uncertainty factor is above

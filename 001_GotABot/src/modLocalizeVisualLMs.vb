@@ -152,15 +152,13 @@ Module modLocalizeVisualLMs
         ftnFindPoseFromLM = tbpReferencePose
 
         Dim sngRelativeLMAngle As Single
-        Dim sngBottoLMRelativeAngle As Single
         Dim PoseFromLM As typeBotPose
 
-        ' decode the string returned from Emugo Object Recognition algorithm
+        ' decode the string returned from Emgu Object Recognition algorithm
         Dim ImageRecognized As typeImageRecognized = ftnDecodeRecognitionString(strImageRecognized)
         Dim tlmLMRecognised As typeLandMark = ftnGetLandMarkDetails(ImageRecognized.Name, ImageRecognized.intNumber)
 
         ' get angles for recognized LM
-        sngBottoLMRelativeAngle = ftnLMtoBotAngle(ImageRecognized, tbpReferencePose.Orientation)
         sngRelativeLMAngle = ftnRelativeLandMarkBearing(ImageRecognized)
 
         ' increment recognized count for this LM (if name in derived from name provided)
@@ -235,7 +233,7 @@ Module modLocalizeVisualLMs
 
     End Function
     Public Function ftnDecodeRecognitionString(ByVal strImageRecognized As String) As typeImageRecognized
-        ' decode the string returned from Emugo Object Recognition algorithm
+        ' decode the string returned from Emgu Object Recognition algorithm
         On Error Resume Next
         Dim arrStr() As String
         Dim arrSubstr() As String
@@ -428,13 +426,13 @@ Module modLocalizeVisualLMs
         ' this is the values that are "on the max and min markers" - not corrected for BOT alpha!
         Dim sngBotO As Single
         Dim tmcTestLocation As typeMapCoordinate
-        Dim intSumOrientationX As Short
+        Dim intCandidateOrientation As Short
         Dim tmcMin As typeMapCoordinate
         Dim tmcMax As typeMapCoordinate
         Dim intStartAngle As Short
         Dim intEndAngle As Short
-        Dim intEndAngleA As Short
-        Dim intStartAngleA As Short
+        Dim intLowestValidAngle As Short
+        Dim intHighestValidAngle As Short
 
         ' The bounding box starts from these values and is widened only by candidate locations
         ' that pass ftnLocationOKForLM.
@@ -444,22 +442,20 @@ Module modLocalizeVisualLMs
         tmcMax.Y = 0
 
         Call subFindStartEndAngles(tbpReferencePose, intStartAngle, intEndAngle)
-        intEndAngleA = intEndAngle
-        intStartAngleA = intStartAngle
+        intLowestValidAngle = intEndAngle
+        intHighestValidAngle = intStartAngle
 
         '----- Actual Alpha Angles
-        For intSumOrientationX = intStartAngle To intEndAngle
-            sngBotO = ftnLMtoBotAngle(tirLandMark, ftnConvertTo360(intSumOrientationX))
+        For intCandidateOrientation = intStartAngle To intEndAngle
+            sngBotO = ftnLMtoBotAngle(tirLandMark, ftnConvertTo360(intCandidateOrientation))
 
             tmcTestLocation = ftnLocationFromLocation(tlmLandMark.LandMarkLocation, sngBotO, tirLandMark.Range)
 
             ' test to see that this location is OK
             If ftnLocationOKForLM(tmcTestLocation, tlmLandMark, tbpReferencePose) Then
 
-                ' The two names are swapped in meaning here: intEndAngleA shrinks to the lowest
-                ' valid orientation and intStartAngleA grows to the highest.
-                If intSumOrientationX < intEndAngleA Then intEndAngleA = intSumOrientationX
-                If intSumOrientationX > intStartAngleA Then intStartAngleA = intSumOrientationX
+                If intCandidateOrientation < intLowestValidAngle Then intLowestValidAngle = intCandidateOrientation
+                If intCandidateOrientation > intHighestValidAngle Then intHighestValidAngle = intCandidateOrientation
 
                 If (tmcTestLocation.X > tmcMax.X) Then tmcMax.X = tmcTestLocation.X
                 If (tmcTestLocation.Y > tmcMax.Y) Then tmcMax.Y = tmcTestLocation.Y
@@ -470,7 +466,7 @@ Module modLocalizeVisualLMs
                 subDrawSmallLimeCircle(tmcTestLocation)
 
             End If
-        Next intSumOrientationX
+        Next intCandidateOrientation
         Call subDoEventsIfMainThread()
 
         ' now find the central point which is important, but must ensure that it is valid and if not move in because this is now a valid location
@@ -479,14 +475,14 @@ Module modLocalizeVisualLMs
                 ' Angles are taken to the +/-180 range before differencing when the heading points
                 ' right, so a spread either side of 0/360 is measured as a small gap, not nearly
                 ' 360.
-                ftnPoseFromLM_Loop.OrientationUncertainty = Abs(ftnConvertTo180(intStartAngleA) - ftnConvertTo180(intEndAngleA)) / 2
+                ftnPoseFromLM_Loop.OrientationUncertainty = Abs(ftnConvertTo180(intHighestValidAngle) - ftnConvertTo180(intLowestValidAngle)) / 2
             Else
-                ftnPoseFromLM_Loop.OrientationUncertainty = Abs(intStartAngleA - intEndAngleA) / 2
+                ftnPoseFromLM_Loop.OrientationUncertainty = Abs(intHighestValidAngle - intLowestValidAngle) / 2
             End If
 
             ' The heading is the middle of the valid sweep. For example, valid angles 80 to 100
             ' give an uncertainty of 10 and an orientation of 90.
-            ftnPoseFromLM_Loop.Orientation = ftnConvertTo360(intEndAngleA + ftnPoseFromLM_Loop.OrientationUncertainty)
+            ftnPoseFromLM_Loop.Orientation = ftnConvertTo360(intLowestValidAngle + ftnPoseFromLM_Loop.OrientationUncertainty)
             ' The 20 degree cap comes after the centre is computed, so capping never shifts the
             ' heading.
             If ftnPoseFromLM_Loop.OrientationUncertainty > 20 Then ftnPoseFromLM_Loop.OrientationUncertainty = 20

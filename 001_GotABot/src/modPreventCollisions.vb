@@ -17,7 +17,7 @@ Module modPreventCollisions
             Dim sngStopRange As Single
             Dim sngStopRangeFudgeFactor As Single
             Dim boolReportCollision As Boolean
-            Dim sngExpectedDistanceTraveled As Single
+            Dim sngRemainingMoveDistance As Single
 
             ' The stop range grows with speed: 40 inches at velocity 50, 20 inches at 25.
             sngStopRange = ftnInchesToMapUnits(40) * sngBotLinearVelocity / 50
@@ -43,17 +43,17 @@ Module modPreventCollisions
 
                         ' This is what remains of the commanded move: the commanded distance minus
                         ' the distance from the start pose.
-                        sngExpectedDistanceTraveled = sngMoveDistanceOrAngle - ftnDistanceBetweenLocations(tbpStartingPose.Location, tbpPose.Location)
+                        sngRemainingMoveDistance = sngMoveDistanceOrAngle - ftnDistanceBetweenLocations(tbpStartingPose.Location, tbpPose.Location)
                         ' The last stretch, under the fudge distance, is not checked.
-                        If sngExpectedDistanceTraveled > sngStopRangeFudgeFactor Then
+                        If sngRemainingMoveDistance > sngStopRangeFudgeFactor Then
 
                             'Look ahead along the rest of the move.  If anything close is there, raise the collision event and wait for the motors to stop.
-                            trvObstacleVector = modObstacle.ftnObstacleVectorTop(tbpPose, sngExpectedDistanceTraveled, True)
+                            trvObstacleVector = modObstacle.ftnObstacleVectorTop(tbpPose, sngRemainingMoveDistance, True)
                             sngRangeAhead = modObstacle.ftnObstacleForwardDistance(trvObstacleVector)
 
                             ' The event is raised only while still moving, with the obstacle
                             ' inside both the rest of the move and the speed-scaled stop range.
-                            If sngRangeAhead < sngExpectedDistanceTraveled And sngRangeAhead < sngStopRange And sngExpectedDistanceTraveled > sngStopRangeFudgeFactor And boolBotIsMoving Then
+                            If sngRangeAhead < sngRemainingMoveDistance And sngRangeAhead < sngStopRange And sngRemainingMoveDistance > sngStopRangeFudgeFactor And boolBotIsMoving Then
                                 RaiseEvent evntCollisionPredicted()
                                 subWait(100)
                                 ' Waits until the motors stop, so one obstacle raises one event
