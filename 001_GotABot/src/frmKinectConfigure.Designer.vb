@@ -1,4 +1,4 @@
-' frmKinectConfigure designer part: the controls of the Kinect settings window, written from the callers of frmKinectConfigure.
+' frmKinectConfigure designer part: the controls of the Kinect settings window.
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class frmKinectConfigure
     Inherits System.Windows.Forms.Form

@@ -1,4 +1,4 @@
-' frmKinectConfigure: Kinect settings window of GotABot (Tools > Kinect Configure), written from its callers because its file was missing.
+' frmKinectConfigure: Kinect settings window of GotABot (Tools > Kinect Configure).
 Imports System.Net
 Imports System.Windows.Forms
 

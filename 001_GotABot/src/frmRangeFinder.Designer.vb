@@ -1,4 +1,4 @@
-' frmRangeFinder designer part: the controls of the range finder window, written from the callers of frmRangeFinder.
+' frmRangeFinder designer part: the controls of the range finder window.
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class frmRangeFinder
     Inherits System.Windows.Forms.Form

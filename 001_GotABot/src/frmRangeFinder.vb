@@ -1,4 +1,4 @@
-' frmRangeFinder: range finder window of GotABot (Bot > Range Finders), written from its callers because its file was missing.
+' frmRangeFinder: range finder window of GotABot (Bot > Range Finders).
 Imports System.Math
 Imports System.Windows.Forms
 

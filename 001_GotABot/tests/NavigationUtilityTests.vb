@@ -1,8 +1,8 @@
 Imports Xunit
 
-' Mends in the map conversion, the path legs and the angle comparison, checked on the shipped map.
+' The map conversion, the path legs, the angle comparison, points from a pose and the wait, checked on the shipped map.
 <Collection("GotABot")>
-Public Class NavigationMendTests
+Public Class NavigationUtilityTests
     Public Sub New()
         boolSimulatedMovement = False
         boolStop = False
